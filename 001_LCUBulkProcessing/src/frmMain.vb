@@ -353,6 +353,9 @@ Public Class frmMain
             SlowStatusToolStripMenuItem.Checked = True
         End If
     End Sub
+    Private Sub ExitToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ExitToolStripMenuItem.Click
+        Me.Close()
+    End Sub
     Private Sub UpdateHostLocation()
         If My.Computer.FileSystem.FileExists(Application.StartupPath + "\albedex_bulk_address.tis") Then
             Try
@@ -405,6 +408,7 @@ Public Class frmMain
     End Sub
     Private Sub tmrCheckForFile_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmrCheckForFile.Tick
         tmrCheckForFile.Enabled = False
+        UpdateHostLocation()
         LBLHOST.Text = gbl_Host
         HostToolStripMenuItem.Text = "Host: " + gbl_Host
         FolderToolStripMenuItem.Text = "Running Directory: " + Application.StartupPath
