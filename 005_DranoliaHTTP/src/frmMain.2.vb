@@ -12,9 +12,9 @@ Partial Public Class frmMain
 	''' <summary>
 	''' Lines already written, kept to skip repeats. Matching is on the full line text.
 	''' </summary>
-	Public Checklist_Working_R11 As List(Of DuplicateChecking)
-	Public Checklist_Working_R13 As List(Of DuplicateChecking)
-	Public Checklist_Working_R14 As List(Of DuplicateChecking)
+	Public Checklist_Working_R11 As New List(Of DuplicateChecking)
+	Public Checklist_Working_R13 As New List(Of DuplicateChecking)
+	Public Checklist_Working_R14 As List(Of DuplicateChecking) = Checklist_Working_R11
 #End Region
 
 
@@ -203,6 +203,70 @@ Partial Public Class frmMain
 			End Try
 		End If
     End Sub
+
+    ''' <summary>
+    ''' Token from the VOIP NOW server, then the call history published after the resume point.
+    ''' </summary>
+    Private Sub Routine13()
+        WriteToDebug("*******  Begin Routine 13 ********", "NORMAL")
+        Dim tmpAccessToken_holder As String = GetRoutine13_Token()
+        If tmpAccessToken_holder <> "PROB" Then
+            Dim tmpConnectStr As String = "https://" & gbl_IPAddr & "/uapi/phoneCalls/@me/@all/@history?startDate=" & gblLastCollectedValue_Routine13.ToString("yyyy-MM-ddTHH:mm:ss")
+            WriteToDebug("R13_2 (001a)- tmpConnectStr=" & tmpConnectStr, "NORMAL")
+            Dim tmpClient As System.Net.HttpWebRequest = System.Net.HttpWebRequest.Create(New Uri(tmpConnectStr))
+            tmpClient.Timeout = 300000
+            tmpClient.ReadWriteTimeout = 300000
+            tmpClient.Method = "GET"
+            tmpClient.Headers.Add("Authorization", "Bearer " & tmpAccessToken_holder)
+            Try
+                Dim tmpRespose As System.Net.WebResponse = tmpClient.GetResponse
+                Dim tmpReader As New System.IO.StreamReader(tmpRespose.GetResponseStream, System.Text.Encoding.Default)
+                Dim tmpRtnString As String = tmpReader.ReadToEnd()
+                tmpReader.Close()
+                tmpRespose.Close()
+                ' The parser writes a record when the next record's "id": key arrives, so one more
+                ' key follows the last record.
+                ProcessDataForRountine_13(tmpRtnString & ",""id"":")
+            Catch ex As Exception
+                WriteToDebug("R13_2 - PROB=" & ex.Message, "NORMAL")
+            End Try
+        Else
+            UpdateStatus("Routine 13 - token problem", True)
+        End If
+        CheckR13_Buffer()
+        Save_TempData(Checklist_Working_R13, gblLastCollectedValue_Routine13.ToString("yyyy-MM-dd HH:mm:ss"))
+        WriteToDebug("---------- End Routine 13 ---------", "NORMAL")
+    End Sub
+    Private Function GetRoutine13_Token() As String
+        Dim tmpToken As String = "PROB"
+        Dim tmpClient As System.Net.HttpWebRequest = System.Net.HttpWebRequest.Create(New Uri("https://" & gbl_IPAddr & "/oauth/token.php"))
+        tmpClient.Timeout = 300000
+        tmpClient.ReadWriteTimeout = 300000
+        tmpClient.Method = "POST"
+        tmpClient.ContentType = "application/x-www-form-urlencoded"
+        Try
+            Dim bytes() As Byte = System.Text.Encoding.ASCII.GetBytes("client_id=" & gbl_clientID & "&client_secret=" & gbl_Password & "&grant_type=client_credentials")
+            tmpClient.GetRequestStream().Write(bytes, 0, bytes.Length)
+            Dim tmpRespose As System.Net.WebResponse = tmpClient.GetResponse
+            Dim tmpReader As New System.IO.StreamReader(tmpRespose.GetResponseStream, System.Text.Encoding.Default)
+            Dim tmpRtnString As String = tmpReader.ReadToEnd().Replace("""", "").Replace("{", "").Replace("}", "")
+            tmpReader.Close()
+            tmpRespose.Close()
+            tmpToken = Mid(FindTextInCDR_R12("access_token", tmpRtnString), 14)
+        Catch ex As Exception
+            WriteToDebug("R13_1 - PROB=" & ex.Message, "NORMAL")
+            tmpToken = "PROB"
+        End Try
+        Return tmpToken
+    End Function
+	''' <summary>
+	''' The text before the first Marker, or all of it when there is none.
+	''' </summary>
+	Private Function keep_from_start_to_marker(ByVal Text As String, ByVal Marker As String) As String
+		Dim tmpIndex As Integer = Text.IndexOf(Marker)
+		If tmpIndex < 0 Then Return Text
+		Return Text.Substring(0, tmpIndex)
+	End Function
 
 #End Region
 
@@ -679,6 +743,95 @@ Partial Public Class frmMain
 
 		WriteToDebug("End Routine 14_3", "NORMAL")
 
+	End Sub
+	Private Sub GetRoutine14_DataDirect(ByVal TokenID As String)
+
+		Dim tmpDone As Boolean = False
+		Dim tmpCounter As Integer = 1
+
+		Dim tmpConnectStr As String = ""
+
+		'---> Need to loop to this process in case more than one call is needed to download all recs.
+
+		While tmpDone = False
+			' Dates only, so the window covers whole days, from the day before the last collection
+			' through today.
+			tmpConnectStr = "https://graph.microsoft.com/beta/communications/callRecords/getDirectRoutingCalls(fromDateTime=" & gblLastCollectedValue_Routine14.AddDays(-1).ToString("yyyy-MM-dd") & ",toDateTime=" & Now.ToString("yyyy-MM-dd") & ")?$skip=0"
+			WriteToDebug("R14_4 (001a)- tmpConnectStr=" & tmpConnectStr, "NORMAL")
+
+			Dim tmpClient As System.Net.HttpWebRequest = System.Net.HttpWebRequest.Create(New Uri(tmpConnectStr))
+			tmpClient.Timeout = 300000
+			tmpClient.ReadWriteTimeout = 300000
+			tmpClient.Method = "GET"
+			WriteToDebug("R14_4 (001b) - Client Set Up", "NORMAL")
+
+			tmpClient.ContentType = "application/x-www-form-urlencoded"
+			tmpClient.Headers.Add("Authorization", "Bearer " & TokenID)
+			WriteToDebug("R14_4 (001d) - Headers Added", "NORMAL")
+
+			WriteToDebug("R14_4 (002)- Setup HTTP Request", "NORMAL")
+			If gbl_MustUseCertAuth = "YES" Then
+				WriteToDebug("R14_4(002a) - Cert On", "NORMAL")
+				tmpClient.ServerCertificateValidationCallback = Function(sender, certificate, chain, policyErrors) policyErrors = System.Net.Security.SslPolicyErrors.None
+				WriteToDebug("R14_4(002b) - Cert Done", "NORMAL")
+			Else
+				WriteToDebug("R14_4(002c) - No Cert", "NORMAL")
+			End If
+
+			Try
+				Dim tmpRespose As System.Net.WebResponse = tmpClient.GetResponse
+				Dim tmpStream As System.IO.Stream = tmpRespose.GetResponseStream
+				Dim tmpReader As System.IO.StreamReader = New System.IO.StreamReader(tmpStream, System.Text.Encoding.Default)
+				Dim tmpRtnString As String = tmpReader.ReadToEnd()
+				tmpReader.Close()
+				tmpReader = Nothing
+				tmpStream.Close()
+				tmpStream = Nothing
+				tmpRespose.Close()
+				tmpRespose = Nothing
+
+
+				Dim CheckForEmptySetString As String = "[]"
+				' The body counts as empty when it contains "[]" anywhere. Either way, one
+				' successful response ends the loop.
+				If tmpRtnString.Contains(CheckForEmptySetString) = False Then
+					WriteToDebug("R11_4 - Got Some Data", "NORMAL")
+					ProcessDataForRountine_14PSTN(tmpRtnString)
+
+					WriteToDebug("R14_4 - Done Breaking up data", "NORMAL")
+					tmpDone = True
+				Else
+					tmpDone = True
+					WriteToDebug("R14_4 - Empty Data set", "NORMAL")
+				End If
+
+				WriteToDebug("R14_4 (004)- Done Evalulating", "NORMAL")
+			Catch ex As Exception
+			End Try
+		End While
+
+		WriteToDebug("End Routine 14_4", "NORMAL")
+
+	End Sub
+	''' <summary>
+	''' The "Key:value" text of Record up to the next comma; Key & ":" when the key is not there.
+	''' </summary>
+	Private Function FindTextInCDR_R12(ByVal Key As String, ByVal Record As String) As String
+		Dim tmpIndex As Integer = Record.IndexOf(Key & ":")
+		If tmpIndex < 0 Then Return Key & ":"
+		Return keep_from_start_to_marker(Record.Substring(tmpIndex), ",")
+	End Function
+	''' <summary>
+	''' As CheckR13_Buffer: at 30000 entries the five oldest go.
+	''' </summary>
+	Private Sub CheckR14_Buffer()
+		If Checklist_Working_R14.Count >= gbl_MaxBuffer_Large Then
+			Try
+				Checklist_Working_R14.Sort(Function(x, y) x.DateAdded.CompareTo(y.DateAdded))
+				Checklist_Working_R14.RemoveRange(0, 5)
+			Catch ex As Exception
+			End Try
+		End If
 	End Sub
 	Private Sub ProcessDataForRountine_14PSTN(ByVal DataFromPbx As String)
 

@@ -10,6 +10,41 @@ Partial Public Class frmMain
     Private gbl_LastConn As Date
     Private gblAlreadyRunning As Boolean
     Private TheFirstSemaphore As Semaphore
+    Private Const Gbl_TheMainHeading_Version As String = "Dranolia HTTP Ver 2024 10 A"
+    Public gbl_PBXType As Integer
+    Public gbl_Port As String
+    Public gbl_FileName As String
+    Private gblLastCollectedValue As Date
+    Private gblLastCollectedValue_Routine2 As Integer
+    Private gblLastCollectedValue_Routine3 As Date
+    Private gblLastCollectedValue_Routine4 As Date
+    Private gblLastCollectedValue_Routine5 As Integer
+    Private gblLastCollectedValue_Routine7 As Date
+    Private gblLastCollectedValue_Routine8 As Date
+    Private gblLastCollectedValue_Routine9 As Date
+    Private gblLastCollectedValue_Routine11 As Date
+    Private gblLastCollectedValue_Routine12 As Integer
+    Private gblLastCollectedValue_Routine15 As Date
+    Private gblLastCollectedValue_Routine16 As Date
+    Public Checklist_Working_R2 As New List(Of DuplicateChecking)
+    Public Checklist_Working_R3 As New List(Of DuplicateChecking)
+    Public Checklist_Working_R4 As New List(Of DuplicateChecking)
+    Public Checklist_Working_R5 As New List(Of DuplicateChecking)
+    Public Checklist_Working_R7 As New List(Of DuplicateChecking)
+    Public Checklist_Working_R8 As New List(Of DuplicateChecking)
+    Public Checklist_Working_R9 As New List(Of DuplicateChecking)
+    Public Checklist_Working_R12 As New List(Of DuplicateChecking)
+    Public Checklist_Working_R15 As New List(Of DuplicateChecking)
+    Public Checklist_Working_R16 As New List(Of DuplicateChecking)
+    Public Class DuplicateChecking
+        Public Property DateAdded As DateTime
+        Public Property CompleteRec As String
+    End Class
+    ''' <summary>
+    ''' Holds "YES" or "Heartbeat not received". The main tick ends the program on anything but "YES".
+    ''' </summary>
+    Private canprocess As String = "YES"
+    Private gbl_LastHeartBeat As DateTime
 
     Friend WithEvents tmrMainChat As System.Windows.Forms.Timer
     Friend WithEvents lblStatus As Label
@@ -73,11 +108,11 @@ Partial Public Class frmMain
         Return ResultFlag
     End Function
 
-    Private Sub ExitToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ExitToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ExitToolStripMenuItem.Click
         Me.Close()
     End Sub
 
-    Private Sub SlowStatusToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub SlowStatusToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SlowStatusToolStripMenuItem.Click
         If SlowStatusToolStripMenuItem.Checked Then
             SlowStatusToolStripMenuItem.Checked = False
         Else
@@ -85,7 +120,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub SettingsToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub SettingsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SettingsToolStripMenuItem.Click
         ' Polling stops while the dialog is open and restarts with the newly read interval.
         tmrMainChat.Enabled = False
         frmSettings.ShowDialog()
@@ -140,7 +175,7 @@ Partial Public Class frmMain
         End If
     End Function
 
-    Private Sub frmMain_Load(sender As Object, e As EventArgs)
+    Private Sub frmMain_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         SettingsToolStripMenuItem.Enabled = False
         SuperToolStripMenuItem.Visible = False
         If Create_Check_Semaphore() = True Then
@@ -184,5 +219,191 @@ Partial Public Class frmMain
             tmrMainChat.Interval = 100
             tmrMainChat.Enabled = True
         End If
+    End Sub
+    Private Sub PasswordToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PasswordToolStripMenuItem.Click
+        GetSettingsForm()
+    End Sub
+
+    Private Sub SuperToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SuperToolStripMenuItem.Click
+        frmSuper.ShowDialog()
+    End Sub
+
+    ''' <summary>
+    ''' Writes the list to LastData.tis as "DateAdded|CompleteRec" lines, the form ReadFilesIntoGbl
+    ''' reads back, through a .tmp file, and the resume point to w_db_Lastid.tis.
+    ''' </summary>
+    Private Sub Save_TempData(ByVal ListToSave As List(Of DuplicateChecking), ByVal LastValue As String)
+        Try
+            Dim tmpOut As New System.Text.StringBuilder
+            For Each item As DuplicateChecking In ListToSave
+                tmpOut.Append(item.DateAdded.ToString("yyyy-MM-dd HH:mm:ss") & "|" & item.CompleteRec & vbCrLf)
+            Next
+            My.Computer.FileSystem.WriteAllText(Application.StartupPath & "\LastData.tmp", tmpOut.ToString, False, System.Text.Encoding.Default)
+            If My.Computer.FileSystem.FileExists(Application.StartupPath & "\LastData.tis") Then
+                My.Computer.FileSystem.DeleteFile(Application.StartupPath & "\LastData.tis")
+            End If
+            My.Computer.FileSystem.RenameFile(Application.StartupPath & "\LastData.tmp", "LastData.tis")
+            My.Computer.FileSystem.WriteAllText("w_db_Lastid.tis", LastValue, False, System.Text.Encoding.ASCII)
+        Catch ex As Exception
+            WriteToDebug("Save_TempData problem: " & ex.Message, "NORMAL")
+        End Try
+    End Sub
+
+    Private Sub tmrMainChat_Tick(sender As Object, e As EventArgs) Handles tmrMainChat.Tick
+        tmrMainChat.Enabled = False
+        ' Collected records are handed on only after the companion has taken the previous file.
+        If My.Computer.FileSystem.FileExists(Application.StartupPath & "\w_db_DatabaseCDR.tis") = False And My.Computer.FileSystem.FileExists(Application.StartupPath & "\w_db_DatabaseCDR.tmp") = True Then
+            My.Computer.FileSystem.RenameFile(Application.StartupPath & "\w_db_DatabaseCDR.tmp", "w_db_DatabaseCDR.tis")
+        End If
+        If canprocess.ToUpper = "YES" Then
+            Select Case gbl_PBXType
+                Case 10, 13, 14
+                    If LCUPresent = False Then
+                        UpdateStatus("Cannot run this routine on Dranolia Desktop - Contact Dranolia for more information.", True)
+                    ElseIf gbl_PBXType = 10 Then
+                        Routine10()
+                    ElseIf gbl_PBXType = 13 Then
+                        Routine13()
+                    Else
+                        Routine14()
+                    End If
+                Case Else
+                    UpdateStatus("PBX type " & gbl_PBXType.ToString & " has no routine in this program", True)
+            End Select
+            gbl_LastConn = Now
+            statLastConn.Text = "Last Data: " & gbl_LastConn.ToString("yyyy-MM-dd HH:mm:ss")
+        Else
+            UpdateStatus("Problem Authenticating: " & canprocess, True)
+            Application.Exit()
+            Exit Sub
+        End If
+        tmrMainChat.Interval = gbl_interval
+        tmrMainChat.Enabled = True
+    End Sub
+    Private Sub tmrAuthentication_Tick(sender As Object, e As EventArgs) Handles tmrAuthentication.Tick
+        'Routine checks and accepts variables from Hudranolia
+        tmrAuthentication.Enabled = False
+        WriteToDebug("Authentication Start", "AUTH")
+        Try
+            If My.Computer.Name = "DEV-WORKSTATION" Then
+                tsDranoliaHB.Text = "Temp HB :" & Now.ToString("HH:mm:ss")
+                canprocess = "YES"
+                gbl_LastHeartBeat = Now
+                Exit Sub
+            End If
+            tsDranoliaHB.BorderStyle = Border3DStyle.Bump
+            Application.DoEvents()
+
+            'Write Heart beat file to the lcu 
+
+            If My.Computer.FileSystem.FileExists(Application.StartupPath & "\w_HTTP_hb.wes") = False Then
+                WriteToDebug("Auth (010) - Sending HB to LCU ", "AUTH")
+                Try
+                    If My.Computer.FileSystem.FileExists(Application.StartupPath & "\w_HTTP_hb.tmp") Then
+                        My.Computer.FileSystem.DeleteFile(Application.StartupPath & "\w_HTTP_hb.tmp")
+                    End If
+
+                    ' The file is written as .tmp and then renamed, so the reader never sees a
+                    ' partial heartbeat. While a .wes file is still present, the previous one has
+                    ' not been collected and is not overwritten.
+                    If My.Computer.FileSystem.FileExists(Application.StartupPath & "\w_HTTP_hb.wes") = False Then
+                        My.Computer.FileSystem.WriteAllText(Application.StartupPath & "\w_HTTP_hb.tmp", Now.ToString("yyyy-MM-dd HH:mm:ss"), False, System.Text.Encoding.ASCII)
+                        My.Computer.FileSystem.RenameFile(Application.StartupPath & "\w_HTTP_hb.tmp", "w_HTTP_hb.wes")
+                    End If
+                Catch ex As Exception
+
+                End Try
+            End If
+
+
+            ' canprocess only ever holds "YES" or "Heartbeat not received", so this condition
+            ' turns on whether the companion's file is present.
+            If My.Computer.FileSystem.FileExists(Application.StartupPath & "\man_HTTPtofile.tis") = True And (canprocess = "YES" Or canprocess = "Heartbeat not received") Then
+                WriteToDebug("Auth (001) - Waiting access To access File", "Auth")
+                Dim tmpret As String
+                Try
+                    If My.Computer.FileSystem.FileExists(Application.StartupPath & "\man_HTTPtofile.tmp") Then
+                        My.Computer.FileSystem.DeleteFile(Application.StartupPath & "\man_HTTPtofile.tmp")
+                    End If
+                    ' The file is claimed by renaming it before it is read, so the companion
+                    ' cannot rewrite it mid-read. If the rename fails, the tick ends and retries
+                    ' in 5 s.
+                    My.Computer.FileSystem.RenameFile(Application.StartupPath & "\man_HTTPtofile.tis", "man_HTTPtofile.tmp")
+                Catch ex As Exception
+                    WriteToDebug("Auth Caught Ex (008) - " & ex.Message, "Auth")
+                    tmrAuthentication.Interval = 5000
+                    tmrAuthentication.Enabled = True
+                    Exit Sub
+                End Try
+
+                Try
+                    tmpret = My.Computer.FileSystem.ReadAllText(Application.StartupPath & "\man_HTTPtofile.tmp")
+                    My.Computer.FileSystem.DeleteFile(Application.StartupPath & "\man_HTTPtofile.tmp")
+                Catch ex As Exception
+                    WriteToDebug("Auth Caught Ex (007) - " & ex.Message, "Auth")
+                    tmpret = ""
+
+                End Try
+
+                If tmpret <> "" Then
+                    Dim tmpArray() As String = tmpret.Split(",")
+                    ' The fourth field must be this program's own folder with a trailing
+                    ' backslash, compared case-insensitively, so a heartbeat meant for an install
+                    ' in another folder is rejected. A line with fewer than four fields throws and
+                    ' is caught by the outer handler.
+                    If tmpArray(3).TrimStart.TrimEnd.ToUpper = (Application.StartupPath & "\").ToUpper Then
+                        'good to go
+                        WriteToDebug("Auth (004) - Got Valid file checking second check", "Auth")
+                        ' DayOfWeek is 0 for Sunday through 6 for Saturday, so the third field
+                        ' must equal today's DayOfWeek plus 89: 89 on a Sunday, 95 on a Saturday.
+                        ' A non-numeric field throws and is caught by the outer handler.
+                        If ((DateAndTime.Now.DayOfWeek) + 1) = (CInt(tmpArray(2).TrimStart.TrimEnd) - 88) Then
+                            WriteToDebug("Auth (005) - Passed Second check", "Auth")
+                            tsDranoliaHB.Text = "HB Received:" & Now.ToString("HH:mm:ss")
+                            canprocess = "YES"
+                            gbl_LastHeartBeat = Now
+                        Else
+                            'failed second check
+                            WriteToDebug("Auth (006) - Failed Second Check", "Auth")
+                            canprocess = "Heartbeat not received"
+                            tsDranoliaHB.Text = "Invalid Heartbeat"
+
+                        End If
+                    Else
+                        canprocess = "Heartbeat not received"
+                        tsDranoliaHB.Text = "Invalid Heartbeat"
+                        WriteToDebug("Auth (003) - Got An invalid File", "Auth")
+                    End If
+                    Try
+                        My.Computer.FileSystem.DeleteFile(Application.StartupPath & "\man_HTTPtofile.tmp")
+                    Catch ex As Exception
+                        tmrAuthentication.Interval = 5000
+                        tmrAuthentication.Enabled = True
+                        Exit Sub
+                    End Try
+                End If
+            Else
+                ' A heartbeat is good for 188 s. The check runs about every 5 s, so several missed
+                ' files are tolerated before processing is refused.
+                If gbl_LastHeartBeat.AddSeconds(188) < Now Then
+                    WriteToDebug("Auth (002) - Last Heart Beat timedout", "Auth")
+                    canprocess = "Heartbeat not received"
+                    tsDranoliaHB.Text = "Invalid Heartbeat"
+
+                End If
+            End If
+            ' The half-second sleep keeps the Bump border visible as a blink. It blocks the UI for
+            ' that time.
+            Threading.Thread.Sleep(500)
+            tsDranoliaHB.BorderStyle = Border3DStyle.RaisedOuter
+            Application.DoEvents()
+        Catch ex As Exception
+            WriteToDebug("Auth Caught Ex (001) - " & ex.Message, "Auth")
+            tmrAuthentication.Interval = 5000
+            tmrAuthentication.Enabled = True
+        End Try
+        WriteToDebug("Authentication Finish", "Auth")
+        tmrAuthentication.Interval = 5000
+        tmrAuthentication.Enabled = True
     End Sub
 End Class

@@ -21,7 +21,7 @@ Partial Public Class frmMain
     ''' Must be created before ProcessDataForRountine_10 runs. It holds the records already written,
     ''' compared by full text.
     ''' </summary>
-    Public Checklist_Working_R10 As List(Of DuplicateChecking)
+    Public Checklist_Working_R10 As New List(Of DuplicateChecking)
 
     Private Function GetRoutine10_UsersList(ByVal TokenID As String) As String
         Dim ReturnStatus As String = ""
@@ -754,5 +754,53 @@ Partial Public Class frmMain
             ReturnMessage = "PROB"
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Token, then the USERS folder, the user list, the conversations and the token's removal.
+    ''' </summary>
+    Private Sub Routine10()
+        WriteToDebug("*******  Begin Routine 10 ********", "NORMAL")
+        If Not My.Computer.FileSystem.DirectoryExists(Application.StartupPath & "\USERS\") Then My.Computer.FileSystem.CreateDirectory(Application.StartupPath & "\USERS\")
+        Dim tmpToken As String = GetRoutine10_Token()
+        If tmpToken <> "PROB" Then
+            GetRoutine10_UsersList(tmpToken)
+            GetRoutine10_Data(tmpToken)
+            GetRoutine10_DestoryToken(tmpToken)
+        Else
+            UpdateStatus("Routine 10 - token problem", True)
+        End If
+        WriteToDebug("---------- End Routine 10 ---------", "NORMAL")
+    End Sub
+
+    ''' <summary>
+    ''' Client-credentials token from PureCloud, with Basic authorization from the user name (client
+    ''' id) and password (secret). Returns "PROB" on failure.
+    ''' </summary>
+    Private Function GetRoutine10_Token() As String
+        Dim tmpToken As String = "PROB"
+        Dim EncodeString As String = ""
+        EncodeString = Convert.ToBase64String(UTF8Encoding.UTF8.GetBytes(gbl_Username & ":" & gbl_Password))
+        Dim myClient As HttpWebRequest = DirectCast(WebRequest.Create(New Uri("https://login.mypurecloud.ie/oauth/token")), HttpWebRequest)
+        myClient.Timeout = 300000
+        myClient.ReadWriteTimeout = 300000
+        myClient.Method = "POST"
+        myClient.ContentType = "application/x-www-form-urlencoded"
+        myClient.Headers.Add("Authorization", "Basic " & EncodeString)
+        Try
+            Dim bytePostData As Byte() = ASCIIEncoding.ASCII.GetBytes("grant_type=client_credentials")
+            myClient.GetRequestStream.Write(bytePostData, 0, bytePostData.Length)
+            Dim myResp As WebResponse = myClient.GetResponse
+            Dim readStream As New StreamReader(myResp.GetResponseStream, Encoding.Default)
+            Dim DataFromService As String = readStream.ReadToEnd().Replace("""", "").Replace("{", "").Replace("}", "")
+            readStream.Close()
+            myResp.Close()
+            ' FindStringUntilNextComma gives "access_token:VALUE"; Mid from 14 skips the key.
+            tmpToken = Mid(FindStringUntilNextComma(DataFromService & ",", "access_token:"), 14)
+        Catch ex As Exception
+            WriteToDebug("R10_1 - PROB=" & ex.Message, "NORMAL")
+            tmpToken = "PROB"
+        End Try
+        Return tmpToken
+    End Function
 
 End Class

@@ -276,4 +276,46 @@ Namespace Session_Reseller
         End Property
     End Class
     
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.8.4084.0"),  _
+     System.SerializableAttribute(),  _
+     System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.ComponentModel.DesignerCategoryAttribute("code"),  _
+     System.Xml.Serialization.SoapTypeAttribute([Namespace]:="http://billing.example/Porta/SOAP/Session")>  _
+    Partial Public Class LoginRequest
+        
+        '''<remarks/>
+        Public login As String
+        
+        '''<remarks/>
+        Public password As String
+        
+    End Class
+    
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.8.4084.0"),  _
+     System.SerializableAttribute(),  _
+     System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.ComponentModel.DesignerCategoryAttribute("code"),  _
+     System.Xml.Serialization.SoapTypeAttribute([Namespace]:="http://billing.example/Porta/SOAP/Session")>  _
+    Partial Public Class LoginResponse
+        
+        '''<remarks/>
+        Public session_id As String
+        
+    End Class
+    
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.8.4084.0"),  _
+     System.SerializableAttribute(),  _
+     System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.ComponentModel.DesignerCategoryAttribute("code"),  _
+     System.Xml.Serialization.SoapTypeAttribute([Namespace]:="http://billing.example/Porta/SOAP/Session")>  _
+    Partial Public Class ResetPasswordRequest
+        
+        '''<remarks/>
+        Public login As String
+        
+    End Class
+
 End Namespace
