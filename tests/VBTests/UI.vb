@@ -9,7 +9,16 @@ Imports System.Threading
 ''' per thread), answers the modal dialogs the code opens, and reaches private members.
 ''' </summary>
 Public Module UI
+    ''' <summary>The programs' folder: under the test host this is the host's own folder.</summary>
     Public ReadOnly Folder As String = Application.StartupPath
+
+    <ThreadStatic> Private _started As List(Of Form)
+    Private ReadOnly Property Started As List(Of Form)
+        Get
+            If _started Is Nothing Then _started = New List(Of Form)
+            Return _started
+        End Get
+    End Property
 
     ''' <summary>Runs the body on a new STA thread and rethrows what it threw.</summary>
     Public Sub OnUiThread(body As Action)
@@ -19,6 +28,11 @@ Public Module UI
                                     body()
                                 Catch ex As Exception
                                     failure = ex
+                                Finally
+                                    For Each f In Started
+                                        Finish(f)
+                                    Next
+                                    Started.Clear()
                                 End Try
                             End Sub)
         t.SetApartmentState(ApartmentState.STA)
@@ -55,7 +69,8 @@ Public Module UI
                                        If f.Modal AndAlso f.Visible AndAlso Not answered.Contains(f) AndAlso queue.Count > 0 Then
                                            answered.Add(f)
                                            seen.Add(f.Text)
-                                           queue.Dequeue()(f)
+                                           Dim handler = queue.Dequeue()
+                                           f.BeginInvoke(Sub() handler(f))
                                            Exit For
                                        End If
                                    Next
@@ -95,11 +110,16 @@ Public Module UI
     Public Function DefaultForm(program As Assembly, name As String) As Form
         Dim myProject = program.GetTypes().First(Function(x) x.FullName.EndsWith(".My.MyProject"))
         Dim forms = myProject.GetProperty("Forms", BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(Nothing)
-        Return DirectCast(forms.GetType().GetProperty(name).GetValue(forms), Form)
+        Dim f = DirectCast(forms.GetType().GetProperty(name).GetValue(forms), Form)
+        Started.Add(f)
+        Return f
     End Function
 
+    ''' <summary>A field, or a WithEvents control (VB makes those properties).</summary>
     Public Function GetField(o As Object, name As String) As Object
-        Return o.GetType().GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(o)
+        Dim fi = o.GetType().GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
+        If fi IsNot Nothing Then Return fi.GetValue(o)
+        Return o.GetType().GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(o)
     End Function
 
     Public Sub SetField(o As Object, name As String, value As Object)
@@ -117,7 +137,11 @@ Public Module UI
 
     ''' <summary>Closes the form and frees the one-instance semaphore so the next test may start.</summary>
     Public Sub Finish(f As Form)
-        Dim sem = TryCast(GetField(f, "TheFirstSemaphore"), IDisposable)
+        Dim semField = f.GetType().GetField("TheFirstSemaphore", BindingFlags.Instance Or BindingFlags.NonPublic)
+        Dim sem = If(semField Is Nothing, Nothing, TryCast(semField.GetValue(f), IDisposable))
+        ' 002's socket is left open by the program at exit; the process would end it.
+        Dim socketField = f.GetType().GetField("_socket", BindingFlags.Instance Or BindingFlags.NonPublic)
+        If socketField IsNot Nothing AndAlso socketField.GetValue(f) IsNot Nothing Then socketField.GetValue(f).Close()
         If Not f.IsDisposed Then f.Close()
         If sem IsNot Nothing Then sem.Dispose()
         Application.DoEvents()
@@ -126,7 +150,7 @@ Public Module UI
     ''' <summary>Empties the shared working folder of every program's settings and data files.</summary>
     Public Sub CleanFolder()
         Directory.SetCurrentDirectory(Folder)
-        For Each pattern In {"*.txt", "*.tis", "*.wes", "*.brarerix", "*.tmp", "*.tra", "DHS_LCU.exe"}
+        For Each pattern In {"PBX_*.txt", "*.tis", "*.wes", "*.brarerix", "*.tmp", "*.tra", "DHS_LCU.exe", "records.txt", "CHECKING.txt", "DisconnectionLog.txt", "DisplayName.txt", "UnusedData.txt", "*Log*.txt", "Bulk*.txt", "DelayUpload.txt"}
             For Each f In Directory.GetFiles(Folder, pattern)
                 File.Delete(f)
             Next
