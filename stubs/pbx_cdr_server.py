@@ -4,7 +4,7 @@
 Usage: pbx_cdr_server.py PORT RECORDS_FILE
 Listens on 127.0.0.1:PORT. On connect it sends "Welcome"; each ENQ (0x05) is answered with the
 next line of RECORDS_FILE followed by EOT (0x04), or with NAK (0x15) once none is left; ACKs (0x06)
-are read and counted. Each ENQ and ACK is logged on stdout. The line is dropped at once (TCP reset)
+are read and counted. Each connection, ENQ and ACK is logged on stdout. The line is dropped at once (TCP reset)
 when this process ends, as when a PBX goes away.
 """
 import socket
@@ -22,10 +22,14 @@ def serve(port, records):
     print("listening", flush=True)
     while True:
         conn, _ = listener.accept()
+        print("connected", flush=True)
         conn.setsockopt(socket.SOL_SOCKET, socket.SO_LINGER, struct.pack("ii", 1, 0))
         conn.sendall(b"Welcome")
         while True:
-            data = conn.recv(1024)
+            try:
+                data = conn.recv(1024)
+            except OSError:
+                data = b""
             if not data:
                 break
             for byte in data:

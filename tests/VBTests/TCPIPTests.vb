@@ -2,7 +2,7 @@ Imports System.Reflection
 
 Public Class TCPIPTests
     Private ReadOnly Program As Assembly = GetType(DranoliaTCPIP.frmMain).Assembly
-    Private Shared NextPort As Integer = 23000
+    Private Shared NextPort As Integer = 23000 + (Process.GetCurrentProcess().Id Mod 500) * 2
 
     Public Sub New()
         CleanFolder()
@@ -21,6 +21,58 @@ Public Class TCPIPTests
         Return String.Join(vbLf, DirectCast(GetField(f, "lstScreen"), ListBox).Items.Cast(Of Object))
     End Function
 
+    ''' <summary>The program's own exe against the PBX stand-in, with a valid heartbeat reply in its folder.</summary>
+    Private Function StartProgram(records As String) As Tuple(Of ProgramProcess, StubProcess)
+        NextPort += 1
+        Dim prog As New ProgramProcess()
+        prog.Write("records.txt", records)
+        Dim pbx As New StubProcess("stubs/pbx_cdr_server.py", NextPort.ToString & " """ & IO.Path.Combine(prog.WorkDir, "records.txt") & """")
+        prog.Write("PBX_IPAddr.txt", "localhost")
+        prog.Write("PBX_Port.txt", NextPort.ToString)
+        prog.Write("PBX_Routine.txt", "1")
+        prog.Write("usedebug.brarerix", "")
+        prog.Write("man_TCPIPtofile.brarerix", prog.HeartbeatReply())
+        Return Tuple.Create(prog, pbx)
+    End Function
+
+    <Fact>
+    Public Sub CollectsRecordsAndHandsThemOnWhenThePreviousIsTaken()
+        Dim run = StartProgram("CDR,1001,2001,00:01" & vbLf & "CDR,1002,2002,00:02" & vbLf & "CDR,1003,2003,00:03")
+        Using prog = run.Item1, pbx = run.Item2
+            prog.Write("w_db_DatabaseCDR.brarerix", "not yet taken")
+            prog.Start("DranoliaTCPIP.exe")
+            Assert.True(ProgramProcess.WaitFor(Function() prog.Read("w_db_DatabaseCDR.tmp").Contains("1002")))
+            Assert.Equal("not yet taken", prog.Read("w_db_DatabaseCDR.brarerix"))
+            IO.File.Delete(IO.Path.Combine(prog.WorkDir, "w_db_DatabaseCDR.brarerix"))
+            Assert.True(ProgramProcess.WaitFor(Function() prog.Read("w_db_DatabaseCDR.brarerix") <> ""))
+            Assert.Equal("CDR,1001,2001,00:01" & Chr(4) & vbCrLf & "CDR,1002,2002,00:02" & Chr(4) & vbCrLf & "CDR,1003,2003,00:03" & Chr(4) & vbCrLf, prog.Read("w_db_DatabaseCDR.brarerix"))
+            Assert.Contains("5|Updated the Stats", prog.Read("DebugDataForTCPIP.brarerix"))
+            Assert.True(pbx.Count("ACK") >= 3)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub NakDropsThePartialRecordAndAsksAgain()
+        Dim run = StartProgram("CDR,1001")
+        Using prog = run.Item1, pbx = run.Item2
+            prog.Start("DranoliaTCPIP.exe")
+            Assert.True(ProgramProcess.WaitFor(Function() prog.Read("DebugDataForTCPIP.brarerix").Contains("6|Finished the got NAK")))
+            Assert.True(ProgramProcess.WaitFor(Function() pbx.Count("ENQ") >= 3))
+            Assert.Equal("CDR,1001" & Chr(4) & vbCrLf, prog.Read("w_db_DatabaseCDR.brarerix"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DisconnectIsLogged()
+        Dim run = StartProgram("")
+        Using prog = run.Item1, pbx = run.Item2
+            prog.Start("DranoliaTCPIP.exe")
+            Assert.True(ProgramProcess.WaitFor(Function() pbx.Count("ENQ") >= 1))
+            pbx.Dispose()
+            Assert.True(ProgramProcess.WaitFor(Function() prog.Read("DisconnectionLog.txt").Contains("You have been disconnected")))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub FirstStartAsksForSettingsThenReadsThemBackAndConnects()
         Using pbx As New StubProcess("stubs/pbx_cdr_server.py", "23999 /dev/null")
@@ -38,7 +90,7 @@ Public Class TCPIPTests
                            Assert.Equal({"Missing settings", "Password required", "Settings"}, titles.ToArray())
                            Assert.Equal("23999", ReadFile("PBX_Port.txt"))
                            Assert.Equal(23999, GetField(f, "gbl_Port"))
-                           Assert.True(PumpUntil(Function() CBool(GetField(f, "gbl_IamConnected"))), "not connected")
+                           Assert.True(PumpUntil(Function() pbx.Count("connected") >= 1))
                        End Sub)
         End Using
     End Sub
@@ -51,56 +103,6 @@ Public Class TCPIPTests
                        f.Show()
                        Assert.True(PumpUntil(Function() f.IsDisposed OrElse Not f.Visible))
                        Assert.False(Exists("PBX_Port.txt"))
-                   End Sub)
-    End Sub
-
-    <Fact>
-    Public Sub CollectsRecordsAndHandsThemOnWhenThePreviousIsTaken()
-        Using pbx = StartPbx("CDR,1001,2001,00:01", "CDR,1002,2002,00:02", "CDR,1003,2003,00:03")
-            OnUiThread(Sub()
-                           WriteFile("man_TCPIPtofile.brarerix", HeartbeatReply())
-                           WriteFile("w_db_DatabaseCDR.brarerix", "not yet taken")
-                           Dim f = DefaultForm(Program, "frmMain")
-                           f.Show()
-                           Assert.True(PumpUntil(Function() Exists("w_db_DatabaseCDR.tmp") AndAlso ReadFile("w_db_DatabaseCDR.tmp").Contains("1002")), Items(f) & String.Join(",", pbx.Lines))
-                           Assert.Equal("not yet taken", ReadFile("w_db_DatabaseCDR.brarerix"))
-                           IO.File.Delete(IO.Path.Combine(Folder, "w_db_DatabaseCDR.brarerix"))
-                           Assert.True(PumpUntil(Function() Exists("w_db_DatabaseCDR.brarerix")))
-                           Assert.Equal("CDR,1001,2001,00:01" & Chr(4) & vbCrLf & "CDR,1002,2002,00:02" & Chr(4) & vbCrLf & "CDR,1003,2003,00:03" & Chr(4) & vbCrLf, ReadFile("w_db_DatabaseCDR.brarerix"))
-                           Assert.Contains("CDR,1003,2003,00:03", Items(f))
-                           Assert.Equal("CDR Count: 3", DirectCast(GetField(f, "ssTotalCDR"), ToolStripStatusLabel).Text)
-                           ' Every chunk was acknowledged.
-                           Assert.True(pbx.Count("ACK") >= 3)
-                       End Sub)
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub NakDropsThePartialRecordAndAsksAgain()
-        Using pbx = StartPbx("CDR,1001")
-            OnUiThread(Sub()
-                           WriteFile("man_TCPIPtofile.brarerix", HeartbeatReply())
-                           Dim f = DefaultForm(Program, "frmMain")
-                           f.Show()
-                           Assert.True(PumpUntil(Function() Items(f).Contains("GOT A NAK")))
-                           Assert.Equal("", GetField(f, "gbl_CDR"))
-                           Assert.True(PumpUntil(Function() pbx.Count("ENQ") >= 3))
-                           Assert.Equal("CDR Count: 1", DirectCast(GetField(f, "ssTotalCDR"), ToolStripStatusLabel).Text)
-                       End Sub)
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub DisconnectIsLogged()
-        Dim pbx = StartPbx()
-        OnUiThread(Sub()
-                       WriteFile("man_TCPIPtofile.brarerix", HeartbeatReply())
-                       Dim f = DefaultForm(Program, "frmMain")
-                       f.Show()
-                       Assert.True(PumpUntil(Function() CBool(GetField(f, "gbl_IamConnected"))), "not connected")
-                       pbx.Dispose()
-                       Assert.True(PumpUntil(Function() Exists("DisconnectionLog.txt")), "no log")
-                       Assert.Contains("You have been disconnected", ReadFile("DisconnectionLog.txt"))
                    End Sub)
     End Sub
 

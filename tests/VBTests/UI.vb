@@ -10,7 +10,7 @@ Imports System.Threading
 ''' </summary>
 Public Module UI
     ''' <summary>The programs' folder: under the test host this is the host's own folder.</summary>
-    Public ReadOnly Folder As String = Application.StartupPath
+    Public ReadOnly Folder As String = Path.GetDirectoryName(Path.GetFullPath(Environment.GetCommandLineArgs()(0)))
 
     <ThreadStatic> Private _started As List(Of Form)
     Private ReadOnly Property Started As List(Of Form)
@@ -20,24 +20,40 @@ Public Module UI
         End Get
     End Property
 
-    ''' <summary>Runs the body on a new STA thread and rethrows what it threw.</summary>
+    Private ReadOnly Work As New System.Collections.Concurrent.BlockingCollection(Of Action)
+    Private UiThread As Thread
+
+    ''' <summary>
+    ''' Runs the body on the one UI thread all tests share (it pumps messages while idle, so events
+    ''' the programs' sockets send to earlier forms still get through) and rethrows what it threw.
+    ''' </summary>
     Public Sub OnUiThread(body As Action)
+        If UiThread Is Nothing Then
+            UiThread = New Thread(Sub()
+                                      While True
+                                          Dim item As Action = Nothing
+                                          If Work.TryTake(item, 20) Then item() Else Application.DoEvents()
+                                      End While
+                                  End Sub) With {.IsBackground = True}
+            UiThread.SetApartmentState(ApartmentState.STA)
+            UiThread.Start()
+        End If
         Dim failure As Exception = Nothing
-        Dim t As New Thread(Sub()
-                                Try
-                                    body()
-                                Catch ex As Exception
-                                    failure = ex
-                                Finally
-                                    For Each f In Started
-                                        Finish(f)
-                                    Next
-                                    Started.Clear()
-                                End Try
-                            End Sub)
-        t.SetApartmentState(ApartmentState.STA)
-        t.Start()
-        If Not t.Join(240000) Then Throw New TimeoutException("UI thread did not finish")
+        Dim done As New ManualResetEventSlim()
+        Work.Add(Sub()
+                     Try
+                         body()
+                     Catch ex As Exception
+                         failure = ex
+                     Finally
+                         For Each f In Started
+                             Finish(f)
+                         Next
+                         Started.Clear()
+                         done.Set()
+                     End Try
+                 End Sub)
+        If Not done.Wait(240000) Then Throw New TimeoutException("UI thread did not finish")
         If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
     End Sub
 
@@ -141,10 +157,18 @@ Public Module UI
         Dim sem = If(semField Is Nothing, Nothing, TryCast(semField.GetValue(f), IDisposable))
         ' 002's socket is left open by the program at exit; the process would end it.
         Dim socketField = f.GetType().GetField("_socket", BindingFlags.Instance Or BindingFlags.NonPublic)
-        If socketField IsNot Nothing AndAlso socketField.GetValue(f) IsNot Nothing Then socketField.GetValue(f).Close()
-        If Not f.IsDisposed Then f.Close()
+        If socketField IsNot Nothing AndAlso socketField.GetValue(f) IsNot Nothing Then
+            socketField.GetValue(f).Close()
+            ' Its disconnect event waits on this thread (Invoke): let it through before the form goes.
+            Pump(300)
+        End If
         If sem IsNot Nothing Then sem.Dispose()
-        Application.DoEvents()
+        Try
+            If Not f.IsDisposed Then f.Close()
+            f.Dispose()
+            Application.DoEvents()
+        Catch ex As ObjectDisposedException
+        End Try
     End Sub
 
     ''' <summary>Empties the shared working folder of every program's settings and data files.</summary>
