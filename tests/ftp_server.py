@@ -22,6 +22,12 @@ class Handler(base):
 
 if len(sys.argv) > 5:
     Handler.certfile = sys.argv[5]
+
+    # Mono sends PROT without PBSZ first; take PBSZ 0 as given.
+    def ftp_PROT(self, line):
+        self._pbsz = True
+        return TLS_FTPHandler.ftp_PROT(self, line)
+    Handler.ftp_PROT = ftp_PROT
 authorizer = DummyAuthorizer()
 authorizer.add_user(user, password, root, perm="elradfmwMT")
 Handler.authorizer = authorizer

@@ -21,7 +21,7 @@ start)
   mkdir -p /run/mysqld; chown mysql:mysql /run/mysqld
   /usr/sbin/mariadbd --user=mysql --bind-address=127.0.0.1 --port=3306 > $run/mariadb.log 2>&1 & echo $! > $run/mariadb.pid
   pg_ctlcluster 15 main start
-  for i in $(seq 1 60); do mysqladmin ping >/dev/null 2>&1 && break; sleep 1; done
+  for i in $(seq 1 60); do timeout 2 mysqladmin ping >/dev/null 2>&1 && break; sleep 1; done
   mysql -e "CREATE DATABASE IF NOT EXISTS pbx; CREATE USER IF NOT EXISTS 'cdr'@'127.0.0.1' IDENTIFIED BY 'cdrpass'; GRANT ALL ON pbx.* TO 'cdr'@'127.0.0.1';"
   su postgres -c "psql -tc \"SELECT 1 FROM pg_roles WHERE rolname='cdr'\"" | grep -q 1 || su postgres -c "psql -c \"CREATE USER cdr PASSWORD 'cdrpass'\""
   su postgres -c "psql -tc \"SELECT 1 FROM pg_database WHERE datname='pbx'\"" | grep -q 1 || su postgres -c "createdb -O cdr pbx"
@@ -29,6 +29,7 @@ start)
   ;;
 stop)
   for p in ftps ftp sshd mariadb; do [ -f $run/$p.pid ] && kill $(cat $run/$p.pid) 2>/dev/null; rm -f $run/$p.pid; done
+  pkill -f "$here/ftp_server.py"; pkill -f "sshd -D -e -f $run/sshd_config"; timeout 10 mysqladmin shutdown 2>/dev/null
   pg_ctlcluster 15 main stop 2>/dev/null
   true
   ;;
