@@ -459,8 +459,10 @@ Public Class frmMain
             End Try
 
             If IsConnected Then
+                ' Downloads are written straight into CDR, so it must exist as for the FTP path.
+                My.Computer.FileSystem.CreateDirectory(Application.StartupPath & "\CDR")
                 'Read the directory
-                Dim TheList As List(Of SftpFile) = sftpclient.ListDirectory("\", Nothing)
+                Dim TheList As List(Of SftpFile) = sftpclient.ListDirectory("/", Nothing)
                 If TheList.Count >= 1 Then
                     WriteToDebug("Got a directory listing.TheList.Count =" & TheList.Count.ToString, "NORMAL")
                 Else
@@ -622,8 +624,10 @@ Public Class frmMain
             End Try
 
             If IsConnected Then
+                ' Downloads are written straight into CDR, so it must exist as for the FTP path.
+                My.Computer.FileSystem.CreateDirectory(Application.StartupPath & "\CDR")
                 'Read the directory
-                Dim TheList As List(Of SftpFile) = sftpclient.ListDirectory("\", Nothing)
+                Dim TheList As List(Of SftpFile) = sftpclient.ListDirectory("/", Nothing)
                 If TheList.Count >= 1 Then
                     WriteToDebug("Got a directory listing.TheList.Count =" & TheList.Count.ToString, "NORMAL")
                 Else
