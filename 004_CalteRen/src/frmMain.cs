@@ -188,10 +188,11 @@ namespace CalteRen
                             continue;
                         string[] fields = new string[reader.FieldCount];
                         for (int i = 0; i < reader.FieldCount; i++)
-                            fields[i] = reader[i] is DateTime ? ((DateTime)reader[i]).ToString("yyyy-MM-dd HH:mm:ss") : reader[i].ToString();
+                            // MySql.Data gives MySqlDateTime when zero dates are allowed, as CheckForNewTables' connection string does.
+                            fields[i] = reader[i] is DateTime || reader[i] is MySql.Data.Types.MySqlDateTime ? Convert.ToDateTime(reader[i]).ToString("yyyy-MM-dd HH:mm:ss") : reader[i].ToString();
                         DuplicateChecking newRec = new DuplicateChecking();
                         newRec.uniqueid = uniqueid;
-                        newRec.DatetimeOfCall = Conversions.ToDate(reader["calldate"]);
+                        newRec.DatetimeOfCall = Convert.ToDateTime(reader["calldate"]);
                         newRec.CompleteRec = string.Join(",", fields);
                         newRec.DateAdded = DateAndTime.Now;
                         My.MyProject.Computer.FileSystem.WriteAllText(Application.StartupPath + "\\w_db_DatabaseCDR.tmp", newRec.CompleteRec + "\r\n", true, Encoding.ASCII);
