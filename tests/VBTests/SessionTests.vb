@@ -1,0 +1,37 @@
+Imports DranoliaHTTP
+
+''' <summary>005's session proxies against stubs/soap_session_server.py on 127.0.0.1.</summary>
+Public Class SessionTests
+    Private Const Url As String = "http://127.0.0.1:18445/soap/"
+
+    <Fact>
+    Public Sub RetailLoginPingLogout()
+        Using server As New StubProcess("stubs/soap_session_server.py", "18445 demo demopass")
+            Dim service As New Session_Retail.SessionRetailService With {.Url = Url}
+            Dim session = service.login(New Session_Retail.LoginRequest With {.login = "demo", .password = "demopass"})
+            Assert.False(String.IsNullOrEmpty(session.session_id))
+            Assert.Equal(1, service.ping(session.session_id))
+            Assert.Equal(1, service.logout(session.session_id))
+            Assert.ThrowsAny(Of Web.Services.Protocols.SoapException)(Function() service.ping(session.session_id))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ResellerWrongPasswordIsAFaultAndAsyncLoginRaisesCompleted()
+        Using server As New StubProcess("stubs/soap_session_server.py", "18445 demo demopass")
+            Dim service As New Session_Reseller.SessionResellerService With {.Url = Url}
+            Dim fault = Assert.ThrowsAny(Of Web.Services.Protocols.SoapException)(Function() service.login(New Session_Reseller.LoginRequest With {.login = "demo", .password = "wrong"}))
+            Assert.Contains("Invalid login or password", fault.Message)
+            service.reset_password(New Session_Reseller.ResetPasswordRequest With {.login = "demo"})
+            Dim done As New Threading.ManualResetEventSlim()
+            Dim result As Session_Reseller.LoginResponse = Nothing
+            AddHandler service.loginCompleted, Sub(s, e)
+                                                   result = e.Result
+                                                   done.Set()
+                                               End Sub
+            service.loginAsync(New Session_Reseller.LoginRequest With {.login = "demo", .password = "demopass"})
+            Assert.True(done.Wait(20000))
+            Assert.False(String.IsNullOrEmpty(result.session_id))
+        End Using
+    End Sub
+End Class
