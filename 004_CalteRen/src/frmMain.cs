@@ -96,18 +96,24 @@ namespace CalteRen
             return DefaultValue;
         }
 
+        private static int ReadNumberSetting(string FileName, int DefaultValue)
+        {
+            string value = ReadSetting(FileName, "");
+            return Versioned.IsNumeric(value) ? Conversions.ToInteger(value) : DefaultValue;
+        }
+
         // dbchanged tells whether the database the program talks to changed.
         private void ReadDBSettings(ref bool dbchanged)
         {
             string before = TheConnection.IPAddress + "|" + TheConnection.Port + "|" + TheConnection.dbName + "|" + TheConnection.tablename;
             TheConnection.IPAddress = ReadSetting("w_db_IPAddress.brarerix", "127.1.1.1");
-            TheConnection.Port = Versioned.IsNumeric(ReadSetting("w_db_Port.brarerix", "")) ? Conversions.ToInteger(ReadSetting("w_db_Port.brarerix", "")) : 3306;
+            TheConnection.Port = ReadNumberSetting("w_db_Port.brarerix", 3306);
             TheConnection.dbName = ReadSetting("w_db_dbName.brarerix", "");
             TheConnection.UserName = ReadSetting("w_db_UserName.brarerix", "");
             TheConnection.password = ReadSetting("w_db_Password.brarerix", "");
             TheConnection.tablename = ReadSetting("w_db_TableName.brarerix", "");
-            TheConnection.routinenumber = Versioned.IsNumeric(ReadSetting("w_db_Routine.brarerix", "")) ? Conversions.ToInteger(ReadSetting("w_db_Routine.brarerix", "")) : 0;
-            TheConnection.queryspeed = Versioned.IsNumeric(ReadSetting("w_db_QuerySpeed.brarerix", "")) ? Conversions.ToInteger(ReadSetting("w_db_QuerySpeed.brarerix", "")) : 30000;
+            TheConnection.routinenumber = ReadNumberSetting("w_db_Routine.brarerix", 0);
+            TheConnection.queryspeed = ReadNumberSetting("w_db_QuerySpeed.brarerix", 30000);
             TheConnection.LastCollectedValue = ReadSetting("w_db_Lastid.brarerix", "");
             dbchanged = before != TheConnection.IPAddress + "|" + TheConnection.Port + "|" + TheConnection.dbName + "|" + TheConnection.tablename;
             WriteToDebug("Settings read, db changed=" + dbchanged.ToString());

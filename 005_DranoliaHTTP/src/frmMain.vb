@@ -794,8 +794,8 @@ Partial Public Class frmMain
             Dim DataFromService As String = readStream.ReadToEnd().Replace("""", "").Replace("{", "").Replace("}", "")
             readStream.Close()
             myResp.Close()
-            ' FindStringUntilNextComma gives "access_token:VALUE"; Mid from 14 skips the key.
-            tmpToken = Mid(FindStringUntilNextComma(DataFromService & ",", "access_token:"), 14)
+            ' FindTextInCDR_R12 gives "access_token:VALUE"; Mid from 14 skips the key.
+            tmpToken = Mid(FindTextInCDR_R12("access_token", DataFromService), 14)
         Catch ex As Exception
             WriteToDebug("R10_1 - PROB=" & ex.Message, "NORMAL")
             tmpToken = "PROB"
