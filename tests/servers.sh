@@ -4,6 +4,7 @@
 #   FTP 2121  (003, user pbxftp / pbxpass, root /srv/ftp)
 #   sshd 2222 (003 sFTP, user pbxsftp / pbxpass, chroot /srv/sftp)
 #   MariaDB 3306 and PostgreSQL 5432 (004, user cdr / cdrpass, database pbx)
+# and readies the cloud API stand-in's certificate, hosts line and trust (005; the tests start the stand-in).
 here=$(cd "$(dirname "$0")" && pwd)
 run=/tmp/dranolia-servers
 case "$1" in
@@ -25,12 +26,14 @@ start)
   mysql -e "CREATE DATABASE IF NOT EXISTS pbx; CREATE USER IF NOT EXISTS 'cdr'@'127.0.0.1' IDENTIFIED BY 'cdrpass'; GRANT ALL ON pbx.* TO 'cdr'@'127.0.0.1';"
   su postgres -c "psql -tc \"SELECT 1 FROM pg_roles WHERE rolname='cdr'\"" | grep -q 1 || su postgres -c "psql -c \"CREATE USER cdr PASSWORD 'cdrpass'\""
   su postgres -c "psql -tc \"SELECT 1 FROM pg_database WHERE datname='pbx'\"" | grep -q 1 || su postgres -c "createdb -O cdr pbx"
+  bash "$here/../stubs/cloud_api_setup.sh" setup
   sleep 1
   ;;
 stop)
   for p in ftps ftp sshd mariadb; do [ -f $run/$p.pid ] && kill $(cat $run/$p.pid) 2>/dev/null; rm -f $run/$p.pid; done
   pkill -f "$here/ftp_server.py"; pkill -f "sshd -D -e -f $run/sshd_config"; timeout 10 mysqladmin shutdown 2>/dev/null
   pg_ctlcluster 15 main stop 2>/dev/null
+  bash "$here/../stubs/cloud_api_setup.sh" teardown
   true
   ;;
 esac
