@@ -224,9 +224,9 @@ Partial Public Class frmMain
                 Dim tmpRtnString As String = tmpReader.ReadToEnd()
                 tmpReader.Close()
                 tmpRespose.Close()
-                ' The parser writes a record when the next record's "id": key arrives, so one more
-                ' key follows the last record.
-                ProcessDataForRountine_13(tmpRtnString & ",""id"":")
+                ' The parser writes a record when a character follows the next record's "id": key,
+                ' so one more key and a character take the place of the list's closing bracket.
+                ProcessDataForRountine_13(Mid(tmpRtnString, 1, tmpRtnString.LastIndexOf("]")) & ",{""id"":""")
             Catch ex As Exception
                 WriteToDebug("R13_2 - PROB=" & ex.Message, "NORMAL")
             End Try

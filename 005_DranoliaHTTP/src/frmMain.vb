@@ -206,7 +206,8 @@ Partial Public Class frmMain
                 Else
                     'GOT SOME DATA
                     WriteToDebug("R10_3 - Got Some Data", "NORMAL")
-                    ProcessDataForRountine_10(DataFromService)
+                    ' One more marker closes the page's last conversation.
+                    ProcessDataForRountine_10(DataFromService & "{""conversationEnd"":")
                     tmpPageCounter = tmpPageCounter + 1
                     ' Shows the page to be fetched next, since the counter has already moved on.
                     UpdateStatus("Current Page number = " & tmpPageCounter.ToString, False)
@@ -242,7 +243,7 @@ Partial Public Class frmMain
         Dim FoundSpecialChars As Boolean = False
 
         ' Text after the last "conversationEnd" stays in tmpBuild when the loop ends and is not
-        ' processed.
+        ' processed, so GetRoutine10_Data ends each page with one more marker.
         For br = 0 To DataFromPbx.Length - 1
 
             If tmpBuild.Length > 15 Then
