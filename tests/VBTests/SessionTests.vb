@@ -34,4 +34,22 @@ Public Class SessionTests
             Assert.False(String.IsNullOrEmpty(result.session_id))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub UrlDropsDefaultCredentialsOnlyOnLeavingLocalhostWhenNotSetExplicitly()
+        For Each service As Object In {New Session_Retail.SessionRetailService(), New Session_Reseller.SessionResellerService()}
+            service.UseDefaultCredentials = True
+            service.Url = "http://localhost:8080/soap/"
+            service.Url = Url
+            Assert.True(service.UseDefaultCredentials)
+            ' As New leaves it for a localhost address: only one on port 1024 or above counts.
+            SetField(service, "useDefaultCredentialsSetExplicitly", False)
+            service.Url = "http://localhost/soap/"
+            service.Url = Url
+            Assert.True(service.UseDefaultCredentials)
+            service.Url = "http://localhost:8080/soap/"
+            service.Url = Url
+            Assert.False(service.UseDefaultCredentials)
+        Next
+    End Sub
 End Class
