@@ -12,8 +12,9 @@ Serves HTTPS on 127.0.0.1:443, the port of the URLs the code calls, for every na
   /beta/users two a page, each page but the last with an @odata.nextLink to the next.
 - CALLS_JSON, an object of call lists: "conversations" (POST /api/v2/analytics/conversations/details/query:
   conversationStart within the posted interval, by paging; {"totalHits":N} past the end), "phoneCalls"
-  (/uapi/phoneCalls/@me/@all/@history: published after startDate, as "entry" after "paging"), "getPstnCalls" and "getDirectRoutingCalls"
-  (/beta/communications/callRecords/...(fromDateTime=..,toDateTime=..): startDateTime within the two).
+  (/uapi/phoneCalls/@me/@all/@history: published after startDate, as "entry" after "paging"), "getPstnCalls"
+  and "getDirectRoutingCalls" (/beta/communications/callRecords/...(fromDateTime=..,toDateTime=..): startDateTime
+  within the two).
 Prints "listening", then one line a request: METHOD PATH STATUS.
 """
 import base64
