@@ -279,7 +279,7 @@ Public Class frmMain
 
         If Me.lstScreen.InvokeRequired Then
             Dim d As New SetTextCallback(AddressOf SetText)
-            Me.Invoke(d, New Object() {[text]})
+            Me.lstScreen.Invoke(d, New Object() {[text]})
         Else
             Dim WorkingString As String = ""
             WorkingString = [text]

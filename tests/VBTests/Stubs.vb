@@ -63,11 +63,6 @@ Public Class ProgramProcess
         Proc = Process.Start(info)
     End Sub
 
-    Public Sub Kill()
-        If Not Proc.HasExited Then Proc.Kill()
-        Proc.WaitForExit(5000)
-    End Sub
-
     Public Sub Write(name As String, text As String)
         File.WriteAllText(Path.Combine(WorkDir, name), text)
     End Sub

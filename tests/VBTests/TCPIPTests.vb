@@ -35,24 +35,12 @@ Public Class TCPIPTests
         Return Tuple.Create(prog, pbx)
     End Function
 
-    ''' <summary>
-    ''' Starts the exe until it asks the PBX for a record. Under Mono its socket's first event now and
-    ''' then never reaches the form; a person restarts the program, and so does this.
-    ''' </summary>
-    Private Sub StartUntilAsked(prog As ProgramProcess, pbx As StubProcess)
-        For attempt = 1 To 3
-            prog.Start("DranoliaTCPIP.exe")
-            If ProgramProcess.WaitFor(Function() pbx.Count("ENQ") >= 1, 10000) Then Return
-            prog.Kill()
-        Next
-    End Sub
-
     <Fact>
     Public Sub CollectsRecordsAndHandsThemOnWhenThePreviousIsTaken()
         Dim run = StartProgram("CDR,1001,2001,00:01" & vbLf & "CDR,1002,2002,00:02" & vbLf & "CDR,1003,2003,00:03")
         Using prog = run.Item1, pbx = run.Item2
             prog.Write("w_db_DatabaseCDR.brarerix", "not yet taken")
-            StartUntilAsked(prog, pbx)
+            prog.Start("DranoliaTCPIP.exe")
             Assert.True(ProgramProcess.WaitFor(Function() prog.Read("w_db_DatabaseCDR.tmp").Contains("1002")))
             Assert.Equal("not yet taken", prog.Read("w_db_DatabaseCDR.brarerix"))
             IO.File.Delete(IO.Path.Combine(prog.WorkDir, "w_db_DatabaseCDR.brarerix"))
@@ -67,7 +55,7 @@ Public Class TCPIPTests
     Public Sub NakDropsThePartialRecordAndAsksAgain()
         Dim run = StartProgram("CDR,1001")
         Using prog = run.Item1, pbx = run.Item2
-            StartUntilAsked(prog, pbx)
+            prog.Start("DranoliaTCPIP.exe")
             Assert.True(ProgramProcess.WaitFor(Function() prog.Read("DebugDataForTCPIP.brarerix").Contains("6|Finished the got NAK")))
             Assert.True(ProgramProcess.WaitFor(Function() pbx.Count("ENQ") >= 3))
             Assert.Equal("CDR,1001" & Chr(4) & vbCrLf, prog.Read("w_db_DatabaseCDR.brarerix"))
@@ -78,7 +66,7 @@ Public Class TCPIPTests
     Public Sub DisconnectIsLogged()
         Dim run = StartProgram("")
         Using prog = run.Item1, pbx = run.Item2
-            StartUntilAsked(prog, pbx)
+            prog.Start("DranoliaTCPIP.exe")
             Assert.True(ProgramProcess.WaitFor(Function() pbx.Count("ENQ") >= 1))
             pbx.Dispose()
             Assert.True(ProgramProcess.WaitFor(Function() prog.Read("DisconnectionLog.txt").Contains("You have been disconnected")))
