@@ -35,7 +35,8 @@ namespace CalteRen
             public DateTime lastCollected;
             public string LastCollectedValue = "";
             public string CanProcess = "YES";
-            public DateTime Last_GoodHB;
+            // Starts 150 s back against the 188 s timeout, as 003 does, so the companion has 38 s to answer after start.
+            public DateTime Last_GoodHB = DateAndTime.Now.AddSeconds(-150.0);
             public DateTime BRARERIX_Password;
         }
 
@@ -137,6 +138,7 @@ namespace CalteRen
         {
             tmrdatacheck.Enabled = false;
             My.MyProject.Forms.frmSettings.ShowDialog(this);
+            My.MyProject.Forms.frmSettings.Dispose();
             bool dbchanged = false;
             ReadDBSettings(ref dbchanged);
             tmrdatacheck.Enabled = true;
@@ -147,11 +149,12 @@ namespace CalteRen
             return "Server=" + TheConnection.IPAddress + "; Port=" + TheConnection.Port.ToString() + "; Database=" + TheConnection.dbName + "; Uid=" + TheConnection.UserName + "; Pwd=" + TheConnection.password + "; Convert Zero Datetime=True; Connection Timeout=300; Allow Zero Datetime=True;";
         }
 
-        // Routines 1-13 differ only in what the tick allows; each reads rows newer than the last calldate.
+        // Routines 1-13 differ only in what the tick allows; each reads rows from the last calldate on, and the
+        // uniqueid check skips those already taken, so a row arriving later in that same second is still read.
         private int GoAndCheckForData_MySql()
         {
             MySqlConnection myConnection = new MySqlConnection(MySqlConnectionString());
-            MySqlCommand myCommand = new MySqlCommand("SELECT * FROM `" + TheConnection.tablename + "` WHERE calldate > @lastValue ORDER BY calldate", myConnection);
+            MySqlCommand myCommand = new MySqlCommand("SELECT * FROM `" + TheConnection.tablename + "` WHERE calldate >= @lastValue ORDER BY calldate", myConnection);
             myCommand.Parameters.AddWithValue("@lastValue", TheConnection.LastCollectedValue == "" ? "1900-01-01 00:00:00" : TheConnection.LastCollectedValue);
             return GoAndCheckForNewRecords(myConnection, myCommand, false);
         }

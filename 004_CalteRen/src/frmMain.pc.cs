@@ -218,6 +218,9 @@ namespace CalteRen
 
         private void frmMain_FormClosing(System.Object sender, System.Windows.Forms.FormClosingEventArgs e)
         {
+            // Both File > Exit and a paused tick pass here; under Mono a tick's DoEvents can take
+            // the quit message and Application.Run never returns, so the process is ended here.
+            ProjectData.EndApp();
         }
 
         private void DebugToolStripMenuItem_Click(System.Object sender, System.EventArgs e)
@@ -471,8 +474,11 @@ namespace CalteRen
                     {
                         UpdateScreenText("Processing Paused: " + TheConnection.CanProcess, true);
                         // Any CanProcess value other than YES exits the whole application, not
-                        // just this tick.
-                        Application.Exit();
+                        // just this tick: closing the main form ends the process in
+                        // frmMain_FormClosing (raised inside Application.Exit, Mono's exit there
+                        // waits 40 s for its finalizer thread).
+                        Close();
+                        return;
                     }
                 }
                 else

@@ -1,4 +1,6 @@
 using System;
+using System.Collections.Generic;
+using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Reflection;
@@ -35,7 +37,7 @@ namespace CalteRen.Tests
         static frmMain.ConnectionDetails Conn(frmMain f) => (frmMain.ConnectionDetails)Get(f, "TheConnection");
         static T Ctl<T>(frmMain f, string name) => (T)Get(f, name);
 
-        static string Heartbeat(bool valid = true) => "HB,1," + ((int)DateTime.Now.DayOfWeek + (valid ? 89 : 90)) + "," + Folder + "\\";
+        static string Heartbeat(bool valid = true, string folder = null) => "HB,1," + ((int)DateTime.Now.DayOfWeek + (valid ? 89 : 90)) + "," + (folder ?? Folder) + "\\";
 
         static void Settings(string port, string routine, string table = "cdr")
         {
@@ -58,12 +60,45 @@ namespace CalteRen.Tests
                 var f = new frmMain();
                 try { f.Show(); Application.DoEvents(); body(f); }
                 catch (Exception ex) { failure = ex; }
-                finally { if (!f.IsDisposed) f.Close(); f.Dispose(); }
+                // Disposed without closing: closing the main form ends the process (frmMain_FormClosing).
+                finally { f.Dispose(); }
             });
             t.SetApartmentState(ApartmentState.STA);
             t.Start();
             Assert.True(t.Join(120000));
             if (failure != null) throw new Exception(failure.Message, failure);
+        }
+
+        // Runs the action while a timer answers the modal dialogs it opens, in order, as a person would.
+        static void Answering(Action action, params Action<Form>[] handlers)
+        {
+            var queue = new Queue<Action<Form>>(handlers);
+            var answered = new HashSet<Form>();
+            var timer = new System.Windows.Forms.Timer { Interval = 100 };
+            timer.Tick += (s, e) =>
+            {
+                var dialog = Application.OpenForms.Cast<Form>().FirstOrDefault(d => d.Modal && d.Visible && !answered.Contains(d));
+                if (dialog == null || queue.Count == 0) return;
+                answered.Add(dialog);
+                var handler = queue.Dequeue();
+                dialog.BeginInvoke(new Action(() => handler(dialog)));
+            };
+            timer.Start();
+            action();
+            timer.Dispose();
+        }
+
+        static void EnterPassword(frmMain f, string password) =>
+            Answering(Ctl<ToolStripMenuItem>(f, "PasswordToolStripMenuItem").PerformClick, d => { ((frmPassword)d).txtPassword.Text = password; ((frmPassword)d).btnOK.PerformClick(); });
+
+        // Clicks the button with this text (message boxes included).
+        static void Press(Control parent, string text)
+        {
+            foreach (Control c in parent.Controls)
+            {
+                if (c is Button b && b.Text.Replace("&", "") == text) { b.PerformClick(); return; }
+                Press(c, text);
+            }
         }
 
         // A data tick whose query time has come.
@@ -121,21 +156,12 @@ namespace CalteRen.Tests
             {
                 var settings = Ctl<ToolStripMenuItem>(f, "SettingsToolStripMenuItem");
                 var super = Ctl<ToolStripMenuItem>(f, "SuperToolStripMenuItem");
-                void Enter(string password)
-                {
-                    var dialog = My.MyProject.Forms.frmPassword;
-                    var timer = new System.Windows.Forms.Timer { Interval = 100 };
-                    timer.Tick += (s, e) => { if (dialog.Visible) { timer.Stop(); dialog.txtPassword.Text = password; dialog.btnOK.PerformClick(); } };
-                    timer.Start();
-                    Ctl<ToolStripMenuItem>(f, "PasswordToolStripMenuItem").PerformClick();
-                    timer.Dispose();
-                }
-                Enter("<SETTINGS_PASSWORD>");
+                EnterPassword(f, "<SETTINGS_PASSWORD>");
                 Assert.True(settings.Enabled);
                 Assert.False(super.Visible);
-                Enter("<support_password>");
+                EnterPassword(f, "<support_password>");
                 Assert.True(super.Visible);
-                Enter("wrong");
+                EnterPassword(f, "wrong");
                 Assert.True(Conn(f).BRARERIX_Password < DateTime.Now.AddMinutes(-5));
                 Call(f, "tmrHB_Tick", f, EventArgs.Empty);
                 Assert.False(settings.Enabled);
@@ -143,21 +169,62 @@ namespace CalteRen.Tests
         }
 
         [Fact]
-        public void HeartbeatValidThenInvalidAndAPausedTickEndsTheProgram()
+        public void SettingsAreSavedAndAnUnsavedDialogClosedWithYesChangesNothing()
         {
             Settings("3306", "1");
-            Write("man_dbtofile.brarerix", Heartbeat());
             WithForm(f =>
             {
-                Call(f, "tmrHB_Tick", f, EventArgs.Empty);
-                Assert.StartsWith("HB Received", Ctl<ToolStripStatusLabel>(f, "tsDranoliaHB").Text);
-                Assert.True(File.Exists(Path.Combine(Folder, "w_db_hb.wes")));
-                Write("man_dbtofile.brarerix", Heartbeat(valid: false));
-                Call(f, "tmrHB_Tick", f, EventArgs.Empty);
-                Assert.Equal("Invalid Heartbeat", Ctl<ToolStripStatusLabel>(f, "tsDranoliaHB").Text);
-                DataTick(f);
-                Assert.True(f.IsDisposed || !f.Visible);
+                EnterPassword(f, "<SETTINGS_PASSWORD>");
+                var menu = Ctl<ToolStripMenuItem>(f, "SettingsToolStripMenuItem");
+                frmSettings closed = null;
+                Answering(menu.PerformClick, d => { closed = (frmSettings)d; closed.txtPort.Text = "3307"; closed.Close(); }, d => Press(d, "Yes"));
+                Assert.Equal("3306", Read("w_db_Port.brarerix"));
+                // Left undisposed, its finalizer crashed the process at exit under Mono.
+                Assert.True(closed.IsDisposed);
+                Answering(menu.PerformClick, d => { ((frmSettings)d).txtPort.Text = "3307"; ((frmSettings)d).btnSave.PerformClick(); });
+                Assert.Equal(3307, Conn(f).Port);
             });
+        }
+
+        // The program's own exe in a folder of its own with these settings, started with no reply waiting: the
+        // companion answers its heartbeat after the start, collection goes on, and a refused reply then ends the process.
+        [Fact]
+        public void StartWaitsForTheCompanionAndARefusedHeartbeatEndsTheProcess()
+        {
+            MariaDbSql("DROP TABLE IF EXISTS cdr; CREATE TABLE cdr " + string.Format(CdrColumns, "datetime") + ";" +
+                       "INSERT INTO cdr VALUES ('2026-01-01 10:00:00','1001','2001',30,'ANSWERED','1.1');");
+            Settings("3306", "1");
+            Write("w_db_QuerySpeed.brarerix", "1000");
+            string dir = Path.Combine(Path.GetTempPath(), "calteren_" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(dir);
+            foreach (var file in Directory.GetFiles(Path.GetDirectoryName(new Uri(typeof(frmMain).Assembly.CodeBase).LocalPath)).Concat(Directory.GetFiles(Folder, "w_*.brarerix")))
+                File.Copy(file, Path.Combine(dir, Path.GetFileName(file)));
+            string InDir(string name) => Path.Combine(dir, name);
+            bool Until(Func<bool> condition) { for (int i = 0; i < 300 && !condition(); i++) Thread.Sleep(100); return condition(); }
+            var info = new ProcessStartInfo("mono", "CalteRen.exe") { WorkingDirectory = dir, UseShellExecute = false };
+            info.EnvironmentVariables["MONO_IOMAP"] = "all";
+            using (var program = Process.Start(info))
+            {
+                try
+                {
+                    Assert.True(Until(() => File.Exists(InDir("w_db_hb.wes"))));
+                    // The companion answers a moment later, after the first data tick.
+                    Thread.Sleep(1500);
+                    File.WriteAllText(InDir("man_dbtofile.brarerix"), Heartbeat(folder: dir));
+                    Assert.True(Until(() => File.Exists(InDir("w_db_DatabaseCDR.brarerix"))));
+                    Assert.Equal("2026-01-01 10:00:00,1001,2001,30,ANSWERED,1.1\r\n", File.ReadAllText(InDir("w_db_DatabaseCDR.brarerix")));
+                    Assert.False(program.HasExited);
+                    File.WriteAllText(InDir("man_dbtofile.brarerix"), Heartbeat(valid: false, folder: dir));
+                    Assert.True(program.WaitForExit(20000));
+                    Assert.Equal(0, program.ExitCode);
+                }
+                finally
+                {
+                    if (!program.HasExited) program.Kill();
+                    program.WaitForExit();
+                    Directory.Delete(dir, true);
+                }
+            }
         }
 
         [Fact]
@@ -176,11 +243,13 @@ namespace CalteRen.Tests
                 Assert.Contains("1.2|", Read("LastData.brarerix"));
                 DataTick(f);
                 Assert.Equal("", Read("w_db_DatabaseCDR.tmp"));
-                MariaDbSql("INSERT INTO cdr VALUES ('2026-01-01 11:00:00','1003','2003',50,'NO ANSWER','1.3');");
+                // A row of the last collected second that arrives afterwards is read, once.
+                MariaDbSql("INSERT INTO cdr VALUES ('2026-01-01 10:05:00','1003','2003',50,'NO ANSWER','1.3');");
                 File.Delete(Path.Combine(Folder, "w_db_DatabaseCDR.brarerix"));
                 DataTick(f);
-                Assert.Equal("2026-01-01 11:00:00,1003,2003,50,NO ANSWER,1.3\r\n", Read("w_db_DatabaseCDR.brarerix"));
-                Assert.Equal("2026-01-01 11:00:00", Read("w_db_Lastid.brarerix"));
+                Assert.Equal("2026-01-01 10:05:00,1003,2003,50,NO ANSWER,1.3\r\n", Read("w_db_DatabaseCDR.brarerix"));
+                DataTick(f);
+                Assert.Equal("", Read("w_db_DatabaseCDR.tmp"));
             });
         }
 
