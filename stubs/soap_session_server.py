@@ -4,8 +4,9 @@ Session_Reseller proxies); not the billing server.
 
 Usage: soap_session_server.py PORT LOGIN PASSWORD
 Serves http://127.0.0.1:PORT/ : login gives a new session_id for LOGIN/PASSWORD and a SOAP fault
-otherwise, ping answers the user id (1) for a live session and a fault for any other, logout ends
-the session, reset_password is accepted. The reply's namespace is the one the request names.
+otherwise, ping answers the user_id (1) for a live session and a fault for any other, logout ends
+the session (success 1, or 0 for an unknown one), reset_password is accepted (202) for LOGIN and a
+fault for any other login. The reply's namespace is the one the request names.
 """
 import re
 import sys
@@ -47,12 +48,14 @@ class Handler(BaseHTTPRequestHandler):
                 self.fault("Invalid login or password")
         elif method == "ping":
             if field("session_id") in sessions:
-                self.reply(200, '<ns1:pingResponse xmlns:ns1="{}"><result xsi:type="xsd:int">{}</result></ns1:pingResponse>'.format(ns, sessions[field("session_id")]))
+                self.reply(200, '<ns1:pingResponse xmlns:ns1="{}"><user_id xsi:type="xsd:int">{}</user_id></ns1:pingResponse>'.format(ns, sessions[field("session_id")]))
             else:
                 self.fault("Session is not valid")
         elif method == "logout":
             ended = sessions.pop(field("session_id"), None) is not None
-            self.reply(200, '<ns1:logoutResponse xmlns:ns1="{}"><result xsi:type="xsd:int">{}</result></ns1:logoutResponse>'.format(ns, 1 if ended else 0))
+            self.reply(200, '<ns1:logoutResponse xmlns:ns1="{}"><success xsi:type="xsd:int">{}</success></ns1:logoutResponse>'.format(ns, 1 if ended else 0))
+        elif method == "reset_password" and field("login") != LOGIN:
+            self.fault("Unknown login")
         elif method == "reset_password":
             self.send_response(202)
             self.send_header("Content-Length", "0")

@@ -112,6 +112,14 @@ Partial Public Class frmMain
         Me.Close()
     End Sub
 
+    ''' <summary>
+    ''' File > Exit and a refused heartbeat close the form. Under Mono a quit taken by another
+    ''' tick's DoEvents leaves Application.Run waiting with no window, so the process ends here.
+    ''' </summary>
+    Private Sub frmMain_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        End
+    End Sub
+
     Private Sub SlowStatusToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SlowStatusToolStripMenuItem.Click
         If SlowStatusToolStripMenuItem.Checked Then
             SlowStatusToolStripMenuItem.Checked = False
@@ -274,7 +282,9 @@ Partial Public Class frmMain
             statLastConn.Text = "Last Data: " & gbl_LastConn.ToString("yyyy-MM-dd HH:mm:ss")
         Else
             UpdateStatus("Problem Authenticating: " & canprocess, True)
-            Application.Exit()
+            ' Closing ends the process in frmMain_FormClosed (ended from inside Application.Exit,
+            ' Mono waits 40 s for its finalizer thread).
+            Me.Close()
             Exit Sub
         End If
         tmrMainChat.Interval = gbl_interval
@@ -285,12 +295,6 @@ Partial Public Class frmMain
         tmrAuthentication.Enabled = False
         WriteToDebug("Authentication Start", "AUTH")
         Try
-            If My.Computer.Name = "DEV-WORKSTATION" Then
-                tsDranoliaHB.Text = "Temp HB :" & Now.ToString("HH:mm:ss")
-                canprocess = "YES"
-                gbl_LastHeartBeat = Now
-                Exit Sub
-            End If
             tsDranoliaHB.BorderStyle = Border3DStyle.Bump
             Application.DoEvents()
 

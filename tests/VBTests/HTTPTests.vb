@@ -24,6 +24,10 @@ Public Class HTTPTests
         Return f
     End Function
 
+    Private Function HeartbeatTaken(f As Form) As Boolean
+        Return DirectCast(GetField(f, "tsDranoliaHB"), ToolStripStatusLabel).Text.StartsWith("HB Received")
+    End Function
+
     Private Function Menu(f As Form, name As String) As ToolStripMenuItem
         Return DirectCast(GetField(f, name), ToolStripMenuItem)
     End Function
@@ -74,22 +78,21 @@ Public Class HTTPTests
                    End Sub)
     End Sub
 
+    ''' <summary>
+    ''' The program's own exe with no reply from the companion: the heartbeat is refused and the
+    ''' process ends (under Mono the main tick runs inside the heartbeat tick's DoEvents here).
+    ''' </summary>
     <Fact>
-    Public Sub HeartbeatValidThenInvalidEndsTheProgramOnTheNextTick()
-        Settings(10)
-        OnUiThread(Sub()
-                       Dim f = Start()
-                       Dim hb = DirectCast(GetField(f, "tsDranoliaHB"), ToolStripStatusLabel)
-                       Assert.True(PumpUntil(Function() hb.Text.StartsWith("HB Received")))
-                       Assert.True(Exists("w_HTTP_hb.wes"))
-                       WriteFile("man_HTTPtofile.tis", HeartbeatReply(valid:=False))
-                       Tick(f, "tmrAuthentication")
-                       Assert.Equal("Invalid Heartbeat", hb.Text)
-                       File.Delete(Path.Combine(Folder, "w_db_status.wes"))
-                       Tick(f, "tmrMainChat")
-                       Assert.Contains("Problem Authenticating: Heartbeat not received", ReadFile("w_db_status.wes"))
-                       Assert.True(PumpUntil(Function() f.IsDisposed))
-                   End Sub)
+    Public Sub WithoutTheCompanionsReplyTheProcessEnds()
+        Using prog As New ProgramProcess()
+            For Each setting In {"PBX_Type.txt|5", "PBX_IPAddr.txt|127.0.0.1", "PBX_Username.txt|user", "PBX_Password.txt|secret"}
+                prog.Write(setting.Split("|"c)(0), setting.Split("|"c)(1))
+            Next
+            prog.Start("DranoliaHTTP.exe")
+            Assert.True(ProgramProcess.WaitFor(Function() prog.HasExited))
+            Assert.Equal(0, prog.ExitCode)
+            Assert.NotEqual("", prog.Read("w_HTTP_hb.wes"))
+        End Using
     End Sub
 
     <Fact>
@@ -99,8 +102,8 @@ Public Class HTTPTests
         OnUiThread(Sub()
                        Dim f = Start()
                        Assert.Contains("Application Started", ReadFile("w_db_status.wes"))
+                       Assert.True(PumpUntil(Function() HeartbeatTaken(f)))
                        File.Delete(Path.Combine(Folder, "w_db_status.wes"))
-                       SetField(f, "canprocess", "YES")
                        Tick(f, "tmrMainChat")
                        Assert.Equal("REC1" & vbCrLf, ReadFile("w_db_DatabaseCDR.tis"))
                        ' A type this program holds no routine for says so.
@@ -125,16 +128,14 @@ Public Class HTTPTests
         Settings(13)
         OnUiThread(Sub()
                        Dim f = Start()
+                       Assert.True(PumpUntil(Function() HeartbeatTaken(f)))
                        File.Delete(Path.Combine(Folder, "w_db_status.wes"))
-                       SetField(f, "canprocess", "YES")
                        Tick(f, "tmrMainChat")
                        Assert.Contains("Cannot run this routine on Dranolia Desktop", ReadFile("w_db_status.wes"))
                        Dim slow = Menu(f, "SlowStatusToolStripMenuItem")
                        slow.PerformClick()
                        Assert.True(slow.Checked)
                        slow.PerformClick()
-                       Menu(f, "ExitToolStripMenuItem").PerformClick()
-                       Assert.True(f.IsDisposed)
                    End Sub)
     End Sub
 

@@ -17,12 +17,14 @@ Public Class SessionTests
     End Sub
 
     <Fact>
-    Public Sub ResellerWrongPasswordIsAFaultAndAsyncLoginRaisesCompleted()
+    Public Sub ResellerWrongPasswordAndUnknownLoginAreFaultsAndAsyncLoginRaisesCompleted()
         Using server As New StubProcess("stubs/soap_session_server.py", "18445 demo demopass")
             Dim service As New Session_Reseller.SessionResellerService With {.Url = Url}
             Dim fault = Assert.ThrowsAny(Of Web.Services.Protocols.SoapException)(Function() service.login(New Session_Reseller.LoginRequest With {.login = "demo", .password = "wrong"}))
             Assert.Contains("Invalid login or password", fault.Message)
             service.reset_password(New Session_Reseller.ResetPasswordRequest With {.login = "demo"})
+            fault = Assert.ThrowsAny(Of Web.Services.Protocols.SoapException)(Sub() service.reset_password(New Session_Reseller.ResetPasswordRequest With {.login = "nobody"}))
+            Assert.Contains("Unknown login", fault.Message)
             Dim done As New Threading.ManualResetEventSlim()
             Dim result As Session_Reseller.LoginResponse = Nothing
             AddHandler service.loginCompleted, Sub(s, e)

@@ -63,6 +63,18 @@ Public Class ProgramProcess
         Proc = Process.Start(info)
     End Sub
 
+    Public ReadOnly Property HasExited As Boolean
+        Get
+            Return Proc.HasExited
+        End Get
+    End Property
+
+    Public ReadOnly Property ExitCode As Integer
+        Get
+            Return Proc.ExitCode
+        End Get
+    End Property
+
     Public Sub Write(name As String, text As String)
         File.WriteAllText(Path.Combine(WorkDir, name), text)
     End Sub

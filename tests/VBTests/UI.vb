@@ -163,8 +163,8 @@ Public Module UI
             Pump(300)
         End If
         If sem IsNot Nothing Then sem.Dispose()
+        ' Disposed without closing: closing 005's main form ends the process.
         Try
-            If Not f.IsDisposed Then f.Close()
             f.Dispose()
             Application.DoEvents()
         Catch ex As ObjectDisposedException
