@@ -85,9 +85,10 @@ Public Class HTTPTests
     <Fact>
     Public Sub WithoutTheCompanionsReplyTheProcessEnds()
         Using prog As New ProgramProcess()
-            For Each setting In {"PBX_Type.txt|5", "PBX_IPAddr.txt|127.0.0.1", "PBX_Username.txt|user", "PBX_Password.txt|secret"}
-                prog.Write(setting.Split("|"c)(0), setting.Split("|"c)(1))
-            Next
+            prog.Write("PBX_Type.txt", "5")
+            prog.Write("PBX_IPAddr.txt", "127.0.0.1")
+            prog.Write("PBX_Username.txt", "user")
+            prog.Write("PBX_Password.txt", "secret")
             prog.Start("DranoliaHTTP.exe")
             Assert.True(ProgramProcess.WaitFor(Function() prog.HasExited))
             Assert.Equal(0, prog.ExitCode)
