@@ -17,12 +17,6 @@ Public Class BulkTests
         WriteFile("w_s_tsoh.tis", "localhost")
     End Sub
 
-    Private Function Start() As Form
-        Dim f = DefaultForm(Program, "frmMain")
-        f.Show()
-        Return f
-    End Function
-
     Private Function Status(f As Form) As String
         Return DirectCast(GetField(f, "lblStatus"), Label).Text
     End Function
@@ -37,7 +31,7 @@ Public Class BulkTests
     Public Sub StartReadsSettingsAsksForTheDataDumpAndShowsInfo()
         File.WriteAllText(Path.Combine(ServerRoot, Serial & "_Data_Dump.tis"), "127.0.0.1")
         OnUiThread(Sub()
-                       Dim f = Start()
+                       Dim f = StartMain(Program)
                        Assert.Equal("bulkuser", GetField(f, "gbl_UserName"))
                        Assert.Equal(Serial, GetField(f, "gbl_Password"))
                        ' The data dump on the server names the host to use.
@@ -53,7 +47,7 @@ Public Class BulkTests
     <Fact>
     Public Sub HeartbeatFileAndLcuRunningOnlyWhileTheLcuRuns()
         OnUiThread(Sub()
-                       Dim f = Start()
+                       Dim f = StartMain(Program)
                        Tick(f, "tmrHB")
                        Assert.True(Exists("w_bulk_hb.wes"))
                        Assert.False(CBool(GetField(f, "LCURunning")))
@@ -74,7 +68,7 @@ Public Class BulkTests
         WriteFile("albedex_copy_tmp/bulk_albedex.tis", "BULK DATA 1")
         Using lcu = StartLcu()
             OnUiThread(Sub()
-                           Dim f = Start()
+                           Dim f = StartMain(Program)
                            Tick(f, "tmrHB")
                            Tick(f, "tmrCheckForFile")
                            Assert.Equal("BULK DATA 1", File.ReadAllText(Path.Combine(ServerRoot, Serial & ".tis")))
@@ -98,7 +92,7 @@ Public Class BulkTests
         WriteFile("albedex_copy_tmp/bulk_albedex.tis", "BULK DATA")
         Using lcu = StartLcu()
             OnUiThread(Sub()
-                           Dim f = Start()
+                           Dim f = StartMain(Program)
                            Assert.False(CBool(Invoke(f, "CheckIfFtpFileExists", "ftp://localhost:8904/anything.tis")))
                            Tick(f, "tmrHB")
                            Tick(f, "tmrCheckForFile")
@@ -113,7 +107,7 @@ Public Class BulkTests
     Public Sub ConnectionFileIsDeletedOnTheThirtiethTickAndMissingFilesAreReported()
         File.WriteAllText(Path.Combine(ServerRoot, "Dranolia_Connection.tis"), "x")
         OnUiThread(Sub()
-                       Dim f = Start()
+                       Dim f = StartMain(Program)
                        Assert.True(CBool(Invoke(f, "CheckIfFtpFileExists", "ftp://localhost:8904/Dranolia_Connection.tis")))
                        Assert.False(CBool(Invoke(f, "CheckIfFtpFileExists", "ftp://localhost:8904/missing.tis")))
                        SetField(f, "gbl_intdeletecon", 29)
@@ -127,7 +121,7 @@ Public Class BulkTests
     <Fact>
     Public Sub MenusAndANewHostAddress()
         OnUiThread(Sub()
-                       Dim f = Start()
+                       Dim f = StartMain(Program)
                        Dim slow = DirectCast(GetField(f, "SlowStatusToolStripMenuItem"), ToolStripMenuItem)
                        slow.PerformClick()
                        Assert.True(slow.Checked)

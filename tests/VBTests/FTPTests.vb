@@ -35,12 +35,6 @@ Public Class FTPTests
         File.SetLastWriteTime(Path.Combine(root, name), Now.AddHours(-age))
     End Sub
 
-    Private Function Start() As Form
-        Dim f = DefaultForm(Program, "frmMain")
-        f.Show()
-        Return f
-    End Function
-
     ''' <summary>The tick on which the interval has come round: collection, then hand-over.</summary>
     Private Sub CollectionTick(f As Form)
         SetField(f, "gbl_TmrTick", CInt(GetField(f, "gbl_interval")) \ 1000 - 1)
@@ -63,7 +57,7 @@ Public Class FTPTests
                                                       DirectCast(FindControls(Of CheckBox)(s).First(), CheckBox).Checked = True
                                                       Click(s, "Save")
                                                   End Sub)
-                       Dim f = Start()
+                       Dim f = StartMain(Program)
                        Assert.Equal({"Missing settings", "Password required", "Settings"}, titles.ToArray())
                        Assert.Equal("pbxftp", GetField(f, "gbl_UserName"))
                        Assert.Equal(".csv", GetField(f, "gbl_FileExtension"))
@@ -77,7 +71,7 @@ Public Class FTPTests
     Public Sub WrongPasswordEndsTheProgram()
         OnUiThread(Sub()
                        AnswerDialogs(Sub(m) Click(m, "OK"), Password("nope"))
-                       Dim f = Start()
+                       Dim f = StartMain(Program)
                        Assert.True(PumpUntil(Function() f.IsDisposed OrElse Not f.Visible))
                        Assert.False(Exists("PBX_Username.txt"))
                    End Sub)
@@ -93,7 +87,7 @@ Public Class FTPTests
         ServerFile("/srv/ftp", "b.txt", "keep")
         WriteFile("w_db_DatabaseCDR.tis", "previous not taken")
         OnUiThread(Sub()
-                       Dim f = Start()
+                       Dim f = StartMain(Program)
                        CollectionTick(f)
                        Assert.Equal("1,2,3", Cdr("a.csv"))
                        Assert.False(File.Exists("/srv/ftp/a.csv"))
@@ -111,7 +105,7 @@ Public Class FTPTests
         ServerFile("/srv/ftp", "other.txt", "y")
         WriteFile("w_db_DatabaseCDR.tis", "previous not taken")
         OnUiThread(Sub()
-                       Dim f = Start()
+                       Dim f = StartMain(Program)
                        CollectionTick(f)
                        Assert.Equal({"CDR.TXT"}, Directory.GetFiles(Path.Combine(Folder, "CDR")).Select(Function(p) Path.GetFileName(p)).ToArray())
                        Assert.True(File.Exists("/srv/ftp/other.txt"))
@@ -126,7 +120,7 @@ Public Class FTPTests
         ServerFile("/srv/sftp", "new.txt", "other", 1)
         WriteFile("w_db_DatabaseCDR.tis", "previous not taken")
         OnUiThread(Sub()
-                       Dim f = Start()
+                       Dim f = StartMain(Program)
                        CollectionTick(f)
                        Assert.Equal({"new.csv"}, Directory.GetFiles(Path.Combine(Folder, "CDR")).Select(Function(p) Path.GetFileName(p)).ToArray())
                        Assert.Equal(File.GetLastWriteTime("/srv/sftp/new.csv").ToString("yyyy-MM-dd HH:mm:ss"), ReadFile("w_sFTP_Lastid.tis"))
@@ -145,7 +139,7 @@ Public Class FTPTests
         WriteFile("PBX_LastDirectoryListing.txt", "seen.csv" & vbCrLf & "gone.csv" & vbCrLf)
         WriteFile("w_db_DatabaseCDR.tis", "previous not taken")
         OnUiThread(Sub()
-                       Dim f = Start()
+                       Dim f = StartMain(Program)
                        CollectionTick(f)
                        Assert.Equal({"fresh.csv"}, Directory.GetFiles(Path.Combine(Folder, "CDR")).Select(Function(p) Path.GetFileName(p)).ToArray())
                        Dim listing = ReadFile("PBX_LastDirectoryListing.txt").Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
@@ -160,7 +154,7 @@ Public Class FTPTests
         WriteFile("CDR/one.csv", "1")
         WriteFile("CDR/two.csv", "2")
         OnUiThread(Sub()
-                       Dim f = Start()
+                       Dim f = StartMain(Program)
                        Assert.Contains("Application Started", ReadFile("w_db_status.wes"))
                        Tick(f, "tmrMainChat")
                        Dim first = ReadFile("w_db_DatabaseCDR.tis")
@@ -179,7 +173,7 @@ Public Class FTPTests
         FtpSettings()
         WriteFile("man_FTPtofile.tis", HeartbeatReply())
         OnUiThread(Sub()
-                       Dim f = Start()
+                       Dim f = StartMain(Program)
                        Dim hb = DirectCast(GetField(f, "tsDranoliaHB"), ToolStripStatusLabel)
                        Assert.True(PumpUntil(Function() hb.Text.StartsWith("HB Received")))
                        Assert.True(Exists("w_FTP_hb.wes"))
@@ -197,7 +191,7 @@ Public Class FTPTests
     Public Sub SettingsSlowStatusAndExitMenus()
         FtpSettings()
         OnUiThread(Sub()
-                       Dim f = Start()
+                       Dim f = StartMain(Program)
                        Dim titles = AnswerDialogs(Password("TIS"),
                                                   Sub(s)
                                                       Type(s, "txtPath", "/cdr")

@@ -18,12 +18,6 @@ Public Class HTTPTests
         WriteFile("man_HTTPtofile.tis", HeartbeatReply())
     End Sub
 
-    Private Function Start() As Form
-        Dim f = DefaultForm(Program, "frmMain")
-        f.Show()
-        Return f
-    End Function
-
     Private Function HeartbeatTaken(f As Form) As Boolean
         Return DirectCast(GetField(f, "tsDranoliaHB"), ToolStripStatusLabel).Text.StartsWith("HB Received")
     End Function
@@ -36,7 +30,7 @@ Public Class HTTPTests
     Public Sub FirstStartUnlocksSettingsAndTheSettingsAreSavedAndReadBack()
         OnUiThread(Sub()
                        Dim titles = AnswerDialogs(Sub(m) Click(m, "OK"), Password("tis"))
-                       Dim f = Start()
+                       Dim f = StartMain(Program)
                        Assert.Equal({"Missing settings", "Password required"}, titles.ToArray())
                        Assert.True(Menu(f, "SettingsToolStripMenuItem").Enabled)
                        Dim clientBoxShown As Boolean = False
@@ -61,7 +55,7 @@ Public Class HTTPTests
     Public Sub PasswordMenuUnlocksSettingsOrShowsSuperWhoseBoxesMakeFiles()
         Settings(10)
         OnUiThread(Sub()
-                       Dim f = Start()
+                       Dim f = StartMain(Program)
                        Assert.False(Menu(f, "SettingsToolStripMenuItem").Enabled)
                        AnswerDialogs(Password("TIS"))
                        Menu(f, "PasswordToolStripMenuItem").PerformClick()
@@ -101,7 +95,7 @@ Public Class HTTPTests
         Settings(5)
         WriteFile("w_db_DatabaseCDR.tmp", "REC1" & vbCrLf)
         OnUiThread(Sub()
-                       Dim f = Start()
+                       Dim f = StartMain(Program)
                        Assert.Contains("Application Started", ReadFile("w_db_status.wes"))
                        Assert.True(PumpUntil(Function() HeartbeatTaken(f)))
                        File.Delete(Path.Combine(Folder, "w_db_status.wes"))
@@ -128,7 +122,7 @@ Public Class HTTPTests
     Public Sub RoutinesNeedTheLcuAndTheMenusWork()
         Settings(13)
         OnUiThread(Sub()
-                       Dim f = Start()
+                       Dim f = StartMain(Program)
                        Assert.True(PumpUntil(Function() HeartbeatTaken(f)))
                        File.Delete(Path.Combine(Folder, "w_db_status.wes"))
                        Tick(f, "tmrMainChat")
@@ -188,7 +182,7 @@ Public Class HTTPTests
         Using server = Cloud(10, "[{'id':'u-1','name':'Ann Lee','addresses':[{'extension':'1001'}]},{'id':'u-2','name':'Bob Ray','addresses':[{'extension':'1002'}]}]",
                              "{'conversations':[" & conversation("c-1", "2", "u-1") & "," & conversation("c-2", "1", "u-2") & "," & conversation("c-old", "30", "u-1") & "]}")
             OnUiThread(Sub()
-                           Dim f = Start()
+                           Dim f = StartMain(Program)
                            Assert.True(PumpUntil(Function() server.Count("DELETE /api/v2/tokens/me 204") = 1, 60000))
                            Assert.Equal("1002", ReadFile(Path.Combine("USERS", "u 2.txt")))
                            Dim found = Records("w_db_DatabaseCDR.tmp")
@@ -228,7 +222,7 @@ Public Class HTTPTests
         Using server = Cloud(13, "[]", "{'phoneCalls':[" & String.Join(",", phoneCall("101", "5", "8/0 8/0"), phoneCall("102", "4", "8/3"), phoneCall("103", "3", "4/0 4/0 4/2"),
                                                                         phoneCall("104", "2", "2/0 2/0"), phoneCall("105", "1", "2/1 2/1"), phoneCall("100", "30", "8/0")) & "]}")
             OnUiThread(Sub()
-                           Dim f = Start()
+                           Dim f = StartMain(Program)
                            Assert.True(PumpUntil(Function() Exists("LastData.tis"), 60000))
                            Dim found = Records("w_db_DatabaseCDR.tmp")
                            Assert.Equal({"I", "S", "U", "O", "T", "A", "E", "C"}, found.Select(Function(r) r.Substring(0, 1)).ToArray())
@@ -255,7 +249,7 @@ Public Class HTTPTests
                              "{'getPstnCalls':[" & pstn("p-1", ann, "1") & "," & pstn("p-2", "99999999-bbbb-4000-8000-000000000009", "1") & "," & pstn("p-old", ann, "6") & "]," &
                              "'getDirectRoutingCalls':[{'id':'d-1','userId':'" & bob & "','startDateTime':'{d-1}Z','duration':60,'callType':'ByotIn','successfulCall':true,'callerNumber':'+35318000004'}]}")
             OnUiThread(Sub()
-                           Dim f = Start()
+                           Dim f = StartMain(Program)
                            Assert.True(PumpUntil(Function() Exists("LastData.tis"), 60000))
                            Assert.Equal(2, server.Count("GET /beta/users 200"))
                            ' The extension stands between the two MANs and the employee id keeps its quotes; no extension is 9999.

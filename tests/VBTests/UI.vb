@@ -131,6 +131,13 @@ Public Module UI
         Return f
     End Function
 
+    ''' <summary>The program's frmMain shown, as the program starts it.</summary>
+    Public Function StartMain(program As Assembly) As Form
+        Dim f = DefaultForm(program, "frmMain")
+        f.Show()
+        Return f
+    End Function
+
     ''' <summary>A field, or a WithEvents control (VB makes those properties).</summary>
     Public Function GetField(o As Object, name As String) As Object
         Dim fi = o.GetType().GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
