@@ -149,12 +149,13 @@ namespace CalteRen
             return "Server=" + TheConnection.IPAddress + "; Port=" + TheConnection.Port.ToString() + "; Database=" + TheConnection.dbName + "; Uid=" + TheConnection.UserName + "; Pwd=" + TheConnection.password + "; Convert Zero Datetime=True; Connection Timeout=300; Allow Zero Datetime=True;";
         }
 
-        // Routines 1-13 differ only in what the tick allows; each reads rows from the last calldate on, and the
+        // Routines 1-13 differ only in what the tick allows. The first pass after a start reads rows after the saved
+        // calldate (those of that second were taken before the stop); later passes read from the last calldate on, and the
         // uniqueid check skips those already taken, so a row arriving later in that same second is still read.
         private int GoAndCheckForData_MySql()
         {
             MySqlConnection myConnection = new MySqlConnection(MySqlConnectionString());
-            MySqlCommand myCommand = new MySqlCommand("SELECT * FROM `" + TheConnection.tablename + "` WHERE calldate >= @lastValue ORDER BY calldate", myConnection);
+            MySqlCommand myCommand = new MySqlCommand("SELECT * FROM `" + TheConnection.tablename + "` WHERE calldate " + (Checklist_Working.Count == 0 ? ">" : ">=") + " @lastValue ORDER BY calldate", myConnection);
             myCommand.Parameters.AddWithValue("@lastValue", TheConnection.LastCollectedValue == "" ? "1900-01-01 00:00:00" : TheConnection.LastCollectedValue);
             return GoAndCheckForNewRecords(myConnection, myCommand, false);
         }

@@ -251,6 +251,15 @@ namespace CalteRen.Tests
                 DataTick(f);
                 Assert.Equal("", Read("w_db_DatabaseCDR.tmp"));
             });
+            // A restart in the same folder hands over no row again, those of the saved second included.
+            File.Delete(Path.Combine(Folder, "w_db_DatabaseCDR.brarerix"));
+            Write("man_dbtofile.brarerix", Heartbeat());
+            WithForm(f =>
+            {
+                Call(f, "tmrHB_Tick", f, EventArgs.Empty);
+                DataTick(f);
+                Assert.Equal("", Read("w_db_DatabaseCDR.tmp") + Read("w_db_DatabaseCDR.brarerix"));
+            });
         }
 
         [Fact]
