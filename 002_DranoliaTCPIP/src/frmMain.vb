@@ -162,8 +162,10 @@ Public Class frmMain
         End If
         frmPassword.ShowDialog()
         Dim pwd As String = frmPassword.PasswordEntered
+        frmPassword.Dispose()
         If pwd.ToUpper = "CHANGEME" Then
             frmSettings.ShowDialog()
+            frmSettings.Dispose()
             result = True
             GetAllApplicationSettings()
         End If

@@ -761,8 +761,10 @@ Public Class frmMain
         frmPassword.ShowDialog()
 
         Dim PasswordEntered As String = frmPassword.PasswordEntered
+        frmPassword.Dispose()
         If PasswordEntered.ToUpper = "TIS" Then
             frmSettings.ShowDialog()
+            frmSettings.Dispose()
             outputBool = True
             ' Settings are reloaded only when the dialog was reached.
             ReadFilesIntoGbl()

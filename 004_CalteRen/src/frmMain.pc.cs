@@ -188,6 +188,7 @@ namespace CalteRen
         {
             My.MyProject.Forms.frmPassword.ShowDialog();
             string entered = My.MyProject.Forms.frmPassword.PasswordEntered;
+            My.MyProject.Forms.frmPassword.Dispose();
             // The match ignores case on the entered text. The support password also shows the
             // Super menu.
             if (Operators.CompareString(entered.ToUpper(), "<SETTINGS_PASSWORD>", false) == 0 | Operators.CompareString(entered.ToUpper(), "<SUPPORT_PASSWORD>", false) == 0)

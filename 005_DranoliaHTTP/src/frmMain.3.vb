@@ -91,6 +91,7 @@ Partial Public Class frmMain
         End If
         frmPassword.ShowDialog()
         Dim PasswordEntered As String = frmPassword.PasswordEntered
+        frmPassword.Dispose()
         ' The check ignores case. Each accepted entry unlocks a different menu item, and settings
         ' are reloaded only after a match.
         If PasswordEntered.ToUpper = "TIS" Or PasswordEntered.ToUpper = "!SUPPORT" Then
@@ -132,6 +133,7 @@ Partial Public Class frmMain
         ' Polling stops while the dialog is open and restarts with the newly read interval.
         tmrMainChat.Enabled = False
         frmSettings.ShowDialog()
+        frmSettings.Dispose()
         ReadFilesIntoGbl()
         tmrMainChat.Interval = gbl_interval
         tmrMainChat.Enabled = True

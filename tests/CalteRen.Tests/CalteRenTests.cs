@@ -161,7 +161,13 @@ namespace CalteRen.Tests
                 Assert.False(super.Visible);
                 EnterPassword(f, "<support_password>");
                 Assert.True(super.Visible);
-                EnterPassword(f, "wrong");
+                // Shown again, the box starts empty, and closed without OK it counts as a wrong password. Each
+                // showing is disposed after it (.NET runs a kept dialog's Load only once).
+                frmPassword asked = null;
+                string box = null;
+                Answering(Ctl<ToolStripMenuItem>(f, "PasswordToolStripMenuItem").PerformClick, d => { asked = (frmPassword)d; box = asked.txtPassword.Text; d.Close(); });
+                Assert.Equal("", box);
+                Assert.True(asked.IsDisposed);
                 Assert.True(Conn(f).BRARERIX_Password < DateTime.Now.AddMinutes(-5));
                 Call(f, "tmrHB_Tick", f, EventArgs.Empty);
                 Assert.False(settings.Enabled);

@@ -132,7 +132,7 @@ Public Class TCPIPTests
     End Sub
 
     <Fact>
-    Public Sub SettingsMenuAsksPasswordAndClosingUnsavedAsksFirst()
+    Public Sub SettingsMenuAsksPasswordAndClosingUnsavedAsksFirstAndThePasswordAskedAgainStartsEmpty()
         Using pbx = StartPbx()
             OnUiThread(Sub()
                            WriteFile("man_TCPIPtofile.brarerix", HeartbeatReply())
@@ -147,6 +147,20 @@ Public Class TCPIPTests
                            DirectCast(GetField(f, "SettingsToolStripMenuItem"), ToolStripMenuItem).PerformClick()
                            Assert.Equal({"Password required", "Settings", "Are you sure?"}, titles.ToArray())
                            Assert.Equal(port, ReadFile("PBX_Port.txt"))
+                           ' Asked again in the same run, the box starts empty and closing it without OK opens no settings.
+                           ' Each showing is disposed after it (.NET runs a kept dialog's Load only once).
+                           Dim box As String = Nothing
+                           Dim asked As Form = Nothing
+                           titles = AnswerDialogs(Sub(p)
+                                                      asked = p
+                                                      box = FindControls(Of Control)(p).First(Function(x) x.Name = "txtPassword").Text
+                                                      p.Close()
+                                                  End Sub,
+                                                  Sub(s) Click(s, "Clear"))
+                           DirectCast(GetField(f, "SettingsToolStripMenuItem"), ToolStripMenuItem).PerformClick()
+                           Assert.Equal("", box)
+                           Assert.Equal({"Password required"}, titles.ToArray())
+                           Assert.True(asked.IsDisposed)
                            DirectCast(GetField(f, "ExitToolStripMenuItem"), ToolStripMenuItem).PerformClick()
                            Assert.True(f.IsDisposed)
                        End Sub)
