@@ -191,7 +191,7 @@ Public Class HTTPTests
                            Assert.Contains("$LAST_userId:u 1$LAST_ext:1001$ani:tel:+35318002$", found(0))
                            Assert.Contains("$LAST_ext:1002$", found(1))
                            Tick(f, "tmrMainChat")
-                           Assert.Equal(2, server.Count("DELETE /api/v2/tokens/me 204"))
+                           Assert.True(PumpUntil(Function() server.Count("DELETE /api/v2/tokens/me 204") = 2))
                            Assert.Equal(found, Records("w_db_DatabaseCDR.tis"))
                            Assert.False(Exists("w_db_DatabaseCDR.tmp"))
                        End Sub)
@@ -231,7 +231,7 @@ Public Class HTTPTests
                            ' The far end of an answered or unanswered extension call goes to UnusedData.txt.
                            Assert.Equal(2, Regex.Matches(ReadFile("UnusedData.txt"), "->id:10[45],").Count)
                            Tick(f, "tmrMainChat")
-                           Assert.Equal(2, server.Count("GET /uapi/phoneCalls/@me/@all/@history 200"))
+                           Assert.True(PumpUntil(Function() server.Count("GET /uapi/phoneCalls/@me/@all/@history 200") = 2))
                            Assert.False(Exists("w_db_DatabaseCDR.tmp"))
                            Assert.Equal(8, Records("LastData.tis").Length)
                        End Sub)
@@ -251,7 +251,7 @@ Public Class HTTPTests
             OnUiThread(Sub()
                            Dim f = StartMain(Program)
                            Assert.True(PumpUntil(Function() Exists("LastData.tis"), 60000))
-                           Assert.Equal(2, server.Count("GET /beta/users 200"))
+                           Assert.True(PumpUntil(Function() server.Count("GET /beta/users 200") = 2))
                            ' The extension stands between the two MANs and the employee id keeps its quotes; no extension is 9999.
                            Assert.Contains(ann & ",Ann Lee" & Space(23) & ",""E1""" & Space(11) & ",201,Sales" & New String(Chr(0), 25) & vbCrLf, ReadFile(Path.Combine("USER_LIST", "Good_User_List.txt")))
                            Assert.Contains(",Carol Day" & Space(21) & ",""E3""" & Space(11) & ",9999,", ReadFile(Path.Combine("USER_LIST", "Bad_User_List.txt")))
@@ -270,8 +270,8 @@ Public Class HTTPTests
                            WriteFile("usedebug.tis", "")
                            Invoke(f, "ReadFilesIntoGbl")
                            Tick(f, "tmrMainChat")
-                           Assert.Equal(1, server.Count("POST /user/oauth2/v2.0/token 401"))
-                           Assert.Equal(4, server.Count("GET /beta/users 200"))
+                           Assert.True(PumpUntil(Function() server.Count("POST /user/oauth2/v2.0/token 401") = 1))
+                           Assert.True(PumpUntil(Function() server.Count("GET /beta/users 200") = 4))
                            Assert.Contains("Routine 14 - token blank/problem detected PROB", ReadFile("DebugDataForHTTP.tis"))
                        End Sub)
         End Using

@@ -155,8 +155,7 @@ Public Class TCPIPTests
                                                       asked = p
                                                       box = FindControls(Of Control)(p).First(Function(x) x.Name = "txtPassword").Text
                                                       p.Close()
-                                                  End Sub,
-                                                  Sub(s) Click(s, "Clear"))
+                                                  End Sub)
                            DirectCast(GetField(f, "SettingsToolStripMenuItem"), ToolStripMenuItem).PerformClick()
                            Assert.Equal("", box)
                            Assert.Equal({"Password required"}, titles.ToArray())

@@ -20,6 +20,8 @@ Public Module UI
         End Get
     End Property
 
+    ''' <summary>The AnswerDialogs timers of the running test, stopped when its body ends.</summary>
+    Private ReadOnly Answering As New List(Of System.Windows.Forms.Timer)
     Private ReadOnly Work As New System.Collections.Concurrent.BlockingCollection(Of Action)
     Private UiThread As Thread
 
@@ -50,6 +52,10 @@ Public Module UI
                              Finish(f)
                          Next
                          Started.Clear()
+                         For Each t In Answering
+                             t.Dispose()
+                         Next
+                         Answering.Clear()
                          done.Set()
                      End Try
                  End Sub)
@@ -91,6 +97,7 @@ Public Module UI
                                        End If
                                    Next
                                End Sub
+        Answering.Add(timer)
         timer.Start()
         Return seen
     End Function
