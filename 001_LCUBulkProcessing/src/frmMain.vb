@@ -141,6 +141,7 @@ Public Class frmMain
 
                 Dim getResponse As FtpWebResponse = CType(request.GetResponse(), FtpWebResponse)
                 WriteToDebugFile("CheckIfFtpFileExists_0", "Response code:" + getResponse.StatusCode.ToString)
+                getResponse.Close()
                 TheReturnValue = True 'This file returns as ok file is on server
 
             Catch ex As WebException
@@ -161,6 +162,7 @@ Public Class frmMain
                     WriteToDebugFile("CheckIfFtpFileExists2", "Found Problem:" + ex.Message)
                     TheReturnValue = False
                 End Try
+                getResponse.Close()
             End Try
 
         Catch ex As Exception
@@ -194,6 +196,7 @@ Public Class frmMain
             Dim response As FtpWebResponse = DirectCast(request.GetResponse(), FtpWebResponse)
             Dim retDirectoryList As String = response.StatusDescription
             Dim TheStatusCode As FtpStatusCode = response.StatusCode
+            response.Close()
             Select Case TheStatusCode
                 Case FtpStatusCode.FileActionOK
                     TheReturnValue = "Good"
@@ -228,6 +231,7 @@ Public Class frmMain
             Dim response As FtpWebResponse = DirectCast(request.GetResponse(), FtpWebResponse)
             Dim retDirectoryList As String = response.StatusDescription
             Dim TheStatusCode As FtpStatusCode = response.StatusCode
+            response.Close()
             Select Case TheStatusCode
                 Case FtpStatusCode.FileActionOK
                     TheReturnValue = "Good"
@@ -259,7 +263,8 @@ Public Class frmMain
             Dim response As FtpWebResponse = DirectCast(request.GetResponse(), FtpWebResponse)
             Dim responseStream As New StreamReader(response.GetResponseStream())
             TheReturnString = responseStream.ReadToEnd()
-            
+            responseStream.Close()
+            response.Close()
         Catch ex As Exception
 
         End Try
@@ -301,11 +306,12 @@ Public Class frmMain
 
                 WriteOutput("Data Read In")
 
-                Dim reqStream As Stream = getRequest.GetRequestStream()
-                reqStream.Write(dataBytes, 0, dataBytes.Length)
+                Using reqStream As Stream = getRequest.GetRequestStream()
+                    reqStream.Write(dataBytes, 0, dataBytes.Length)
 
-                reqStream.Close()
-                reqStream.Dispose()
+                    reqStream.Close()
+                    reqStream.Dispose()
+                End Using
 
                 WriteOutput("Upload")
 
@@ -320,7 +326,7 @@ Public Class frmMain
                     request.UsePassive = True
 
                     Dim getResponse As FtpWebResponse = CType(request.GetResponse(), FtpWebResponse)
-
+                    getResponse.Close()
                     TheReturnValue = "Good"
                     WriteOutput("Clean Upload")
                     My.Computer.FileSystem.DeleteFile(LocalFilePath + Filename)
@@ -400,8 +406,9 @@ Public Class frmMain
 
             Dim TheReadInData As String = ""
 
-            TheReadInData = ReadDataInFTPFile("ftp://" + gbl_Host + ":8904/" + gbl_LCUSerialNumber + "_Data_Dump.tis")
-            gbl_Host = TheReadInData
+            TheReadInData = ReadDataInFTPFile("ftp://" + gbl_Host + ":8904/" + gbl_LCUSerialNumber + "_Data_Dump.tis").Trim()
+            ' A failed or empty download keeps the host already in use.
+            If TheReadInData <> "" Then gbl_Host = TheReadInData
         Else
             gbl_Host = gbl_Host
         End If
@@ -430,8 +437,8 @@ Public Class frmMain
 
                     If CheckIfFtpFileExists("ftp://" + gbl_Host + ":8904/readytosend.tra") And UserRanFile = False Then
 
-                        RenameFileOnServer("ftp://" + gbl_Host, "readytosend.tra", gbl_LCUSerialNumber + ".tis")
-                        UpdateStatus("File Renamed")
+                        Dim RenameResult As String = RenameFileOnServer("ftp://" + gbl_Host, "readytosend.tra", gbl_LCUSerialNumber + ".tis")
+                        UpdateStatus(If(RenameResult = "Good", "File Renamed", RenameResult))
                         UserRanFile = True
                     End If
 
@@ -441,8 +448,8 @@ Public Class frmMain
                         ReturnInf = SendFileViaFTP(Application.StartupPath + "\albedex_copy_tmp\", "readytosend.wes")
                         If ReturnInf = "Good" Then
                             UpdateStatus("File Uploaded")
-                            RenameFileOnServer("ftp://" + gbl_Host, "readytosend.tra", gbl_LCUSerialNumber + ".tis")
-                            UpdateStatus("File Renamed")
+                            Dim RenameResult As String = RenameFileOnServer("ftp://" + gbl_Host, "readytosend.tra", gbl_LCUSerialNumber + ".tis")
+                            UpdateStatus(If(RenameResult = "Good", "File Renamed", RenameResult))
                         ElseIf ReturnInf = "FilePresent" Then
                             UpdateStatus("Upload Failed: File Present")
                         Else
@@ -475,7 +482,8 @@ Public Class frmMain
                 End Try
                 Cnt += 1
 
-                If Cnt Mod 300 / TheNewDelay = 0 Then
+                ' Ticks in 300 s, rounded up where the delay does not divide 300.
+                If Cnt Mod Math.Ceiling(300 / TheNewDelay) = 0 Then
                     GetTheFinalDataPoint()
                     Cnt = 0
                 End If

@@ -45,6 +45,29 @@ Public Class BulkTests
     End Sub
 
     <Fact>
+    Public Sub TheDataDumpGivesTheHostTrimmedAgainAboutEveryFiveMinutesAndAnEmptyOneKeepsIt()
+        File.WriteAllText(Path.Combine(ServerRoot, Serial & "_Data_Dump.tis"), "127.0.0.1" & vbCrLf)
+        WriteFile("DelayUpload.txt", "7")
+        Using lcu = StartLcu()
+            OnUiThread(Sub()
+                           Dim f = StartMain(Program)
+                           Assert.Equal("127.0.0.1", GetField(f, "gbl_Host"))
+                           Tick(f, "tmrHB")
+                           ' A tick every 7 s: the 43rd asks again.
+                           File.WriteAllText(Path.Combine(ServerRoot, Serial & "_Data_Dump.tis"), " localhost ")
+                           SetField(f, "Cnt", 42)
+                           Tick(f, "tmrCheckForFile")
+                           Assert.Equal("localhost", GetField(f, "gbl_Host"))
+                           File.WriteAllText(Path.Combine(ServerRoot, Serial & "_Data_Dump.tis"), "")
+                           SetField(f, "Cnt", 42)
+                           Tick(f, "tmrCheckForFile")
+                           Assert.Equal("localhost", GetField(f, "gbl_Host"))
+                       End Sub)
+            lcu.Kill()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub HeartbeatFileAndLcuRunningOnlyWhileTheLcuRuns()
         OnUiThread(Sub()
                        Dim f = StartMain(Program)
