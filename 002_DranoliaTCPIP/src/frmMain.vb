@@ -128,7 +128,9 @@ Public Class frmMain
             Else
                 WriteToDebug("Just an IP Connection could not be made to: " & gbl_IPAddressFromFile)
             End If
-
+            ' Cleared, so the sending tick tries again.
+            _socket.Close()
+            _socket = Nothing
         End Try
 
     End Sub
@@ -303,7 +305,7 @@ Public Class frmMain
             WorkingString = ""
         End If
 
-        If WorkingString <> "" And gbl_IamConnected = True And gbl_GotCDR = False Then
+        If WorkingString <> "" And gbl_IamConnected = True And gbl_GotCDR = False And Not WorkingString.Contains("You have been disconnected") Then
             Dim BuildByteArray As Byte() = System.Text.ASCIIEncoding.ASCII.GetBytes(WorkingString)
             ' Each chunk is trimmed, appended and ACKed on its own. The record counts as complete
             ' only when the tick sees a trailing EOT (ChrW(4)).
@@ -312,9 +314,15 @@ Public Class frmMain
             SendToServer("ACK")
         End If
 
-        ' Disconnect text reaches here through _socket_socketDisconnected and SetText.
+        ' Disconnect text reaches here through _socket_socketDisconnected and SetText, for a dropped
+        ' line or a failed connection. The partial record goes and the socket is closed and cleared,
+        ' so the sending tick connects again.
         If WorkingString.Contains("You have been disconnected") Then
             My.Computer.FileSystem.WriteAllText("DisconnectionLog.txt", Now.ToString("yyyy-MM-dd HH:mm:ss") & ": Disconnect message recieved (You have been disconnected)" & vbCrLf, True)
+            gbl_IamConnected = False
+            gbl_CDR = ""
+            _socket.Close()
+            _socket = Nothing
         End If
     End Sub
 
@@ -353,8 +361,21 @@ Public Class frmMain
                 ' one every 10 s.
                 tmrCheckSending.Interval = 10000
             End If
-        Else
-            'do nothing for the time being
+        ElseIf _socket Is Nothing Then
+            ' Not connected and the last try has ended: a new connection every 10 s, a host name
+            ' resolved again as at the start.
+            Try
+                If IsNumeric(Mid(gbl_IPAddressFromFile, 1, 1)) = False Then
+                    gbl_IPAddress = checkip(gbl_IPAddressFromFile)
+                End If
+                _socket = New AsyncSocket
+                _socket.Connect(gbl_IPAddress, gbl_Port)
+            Catch ex As Exception
+                WriteToDebug("Failed to make a connection:" & ex.Message)
+                _socket.Close()
+                _socket = Nothing
+            End Try
+            tmrCheckSending.Interval = 10000
         End If
     End Sub
     Private Sub WriteToScreen(TextToWrite As String)
@@ -560,7 +581,9 @@ Public Class frmMain
                             WriteToDebug("Auth (003) - Got An invalid File", "Auth")
                         End If
                         Try
-                            My.Computer.FileSystem.DeleteFile(Application.StartupPath & "\man_TCPIPtofile.tmp")
+                            If My.Computer.FileSystem.FileExists(Application.StartupPath & "\man_TCPIPtofile.tmp") Then
+                                My.Computer.FileSystem.DeleteFile(Application.StartupPath & "\man_TCPIPtofile.tmp")
+                            End If
                         Catch ex As Exception
                             tmrAuthentication.Interval = 5000
                             tmrAuthentication.Enabled = True

@@ -73,6 +73,34 @@ Public Class TCPIPTests
         End Using
     End Sub
 
+    ''' <summary>The PBX is down at the start, then a PBX played here closes the line (not a reset) in a record.</summary>
+    <Fact>
+    Public Sub ARefusedOrClosedLineIsConnectedAgainAndItsPartialRecordDropped()
+        Dim run = StartProgram("")
+        Using prog = run.Item1
+            run.Item2.Dispose()
+            prog.Start("DranoliaTCPIP.exe")
+            Assert.True(ProgramProcess.WaitFor(Function() prog.Read("DisconnectionLog.txt").Contains("You have been disconnected")))
+            Assert.False(prog.HasExited)
+            Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, NextPort)
+            listener.Start()
+            For Each answer In {"CDR,PART", "CDR,1002" & Chr(4)}
+                Dim accepted = listener.AcceptTcpClientAsync()
+                Assert.True(accepted.Wait(30000))
+                Using pbx = accepted.Result, line = pbx.GetStream()
+                    line.ReadTimeout = 30000
+                    line.Write(Text.Encoding.ASCII.GetBytes("Welcome"), 0, 7)
+                    Assert.Equal(5, line.ReadByte())
+                    line.Write(Text.Encoding.ASCII.GetBytes(answer), 0, answer.Length)
+                    Assert.Equal(6, line.ReadByte())
+                    If answer.EndsWith(Chr(4)) Then Assert.True(ProgramProcess.WaitFor(Function() prog.Read("w_db_DatabaseCDR.brarerix") <> ""))
+                End Using
+            Next
+            listener.Stop()
+            Assert.Equal("CDR,1002" & Chr(4) & vbCrLf, prog.Read("w_db_DatabaseCDR.brarerix"))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub FirstStartAsksForSettingsThenReadsThemBackAndConnects()
         Using pbx As New StubProcess("stubs/pbx_cdr_server.py", "23999 /dev/null")

@@ -70,9 +70,11 @@ Public Class AsyncSocket
         Try
             m_tmpSocket.Shutdown(System.Net.Sockets.SocketShutdown.Both)
             m_tmpSocket.Disconnect(True)
-            m_tmpSocket.Close()
         Catch ex As Exception
 
+        Finally
+            ' Closed even when Shutdown throws, as it does on a socket that never connected.
+            m_tmpSocket.Close()
         End Try
     End Sub
 
@@ -104,14 +106,19 @@ Public Class AsyncSocket
                 ' Raised from the socket callback thread, not the UI thread. TCP does not keep
                 ' message boundaries, so one message may arrive split or merged.
                 RaiseEvent socketDataArrival(m_SocketID, receivedData)
+            Else
+                ' No bytes: the peer closed the connection, so nothing more is read.
+                RaiseEvent socketDisconnected(m_SocketID)
+                Exit Sub
             End If
             ' The same state buffer is reused for every read, so the text must be decoded before
             ' the next read is started.
             workSocket.BeginReceive(state.Buffer, 0, state.BufferSize, 0, New AsyncCallback(AddressOf onDataArrival), state)
         Catch ex As Exception
 
-            ' Disconnection is reported only through this path: any failure in EndReceive or in
-            ' re-arming the receive, including after Close, raises it.
+            ' Besides the peer's close above and a failed connection, disconnection is reported
+            ' through this path: any failure in EndReceive or in re-arming the receive, including
+            ' after Close, raises it.
             RaiseEvent socketDisconnected(m_SocketID)
 
 
@@ -126,8 +133,14 @@ Public Class AsyncSocket
 
     Private Sub onConnectionComplete(ByVal ar As IAsyncResult)
         m_tmpSocket = CType(ar.AsyncState, Net.Sockets.Socket)
-        ' EndConnect rethrows any asynchronous connection failure before the event is raised.
-        m_tmpSocket.EndConnect(ar)
+        ' EndConnect rethrows any asynchronous connection failure (refused, unreachable), which is
+        ' reported as a disconnection.
+        Try
+            m_tmpSocket.EndConnect(ar)
+        Catch ex As Exception
+            RaiseEvent socketDisconnected("null")
+            Exit Sub
+        End Try
         ' Outgoing connections have no ID, so the literal text "null" is passed.
         RaiseEvent socketConnected("null")
         Dim workSocket As Net.Sockets.Socket = m_tmpSocket
