@@ -299,7 +299,7 @@ Public Class frmMain
             request.KeepAlive = True
             request.Method = System.Net.WebRequestMethods.Ftp.DeleteFile
             request.Proxy = Nothing
-            request.GetResponse()
+            request.GetResponse().Close()
 
         Catch ex As Exception
 
@@ -338,9 +338,9 @@ Public Class frmMain
                 If file <> "" Then
                     If gbl_FileName = "*" Then 'Less restricted filename
                         UpdateStatus("Transporting file(s) that match *" & gbl_FileExtension, True)
-                        ' Compares the last four characters, so the extension must include its
-                        ' dot, e.g. ".csv". "a.csv" has length 5, so Mid from 2 gives ".csv".
-                        If Mid(file, Len(file) - 3) = gbl_FileExtension Then
+                        ' Compares the last four characters (a shorter name whole), so the
+                        ' extension must include its dot, e.g. ".csv".
+                        If Strings.Right(file, 4) = gbl_FileExtension Then
                             'collect the file
                             'Create new ftri request to collect the file
                             Dim tmprequest As System.Net.FtpWebRequest = System.Net.WebRequest.Create("ftp://" & gbl_IPAddr & tmp_dubSpacer & gbl_Path & "/" & file)
@@ -469,10 +469,12 @@ Public Class frmMain
                     WriteToDebug("Directory listing blank or did not get", "NORMAL")
                 End If
 
+                ' The watermark this run started from, as the listing need not be in time order.
+                Dim tmp_StartWatermark As DateTime = gbl_LastData_DateTime
                 For Each item As SftpFile In TheList
                     ' The extension may appear anywhere in the name, not only at the end. Only
                     ' files written after the stored watermark are collected.
-                    If item.Name.Contains(gbl_FileExtension) = True And item.LastWriteTime > gbl_LastData_DateTime Then
+                    If item.Name.Contains(gbl_FileExtension) = True And item.LastWriteTime > tmp_StartWatermark Then
                         'Found the file that we want
 
                         Try
@@ -485,9 +487,9 @@ Public Class frmMain
                                 WriteToDebug("Starting Download", "NORMAL")
                                 sftpclient.DownloadFile("/" & item.Name, fs, Nothing)
                                 UpdateStatus("File Has Downloaded " & item.Name)
-                                ' The watermark advances to each downloaded file's write time and
-                                ' is saved after the loop, so a restart resumes from it.
-                                gbl_LastData_DateTime = item.LastWriteTime
+                                ' The watermark advances to the newest downloaded file's write time
+                                ' and is saved after the loop, so a restart resumes from it.
+                                If item.LastWriteTime > gbl_LastData_DateTime Then gbl_LastData_DateTime = item.LastWriteTime
 
                                 WriteToDebug("LD has been updated", "NORMAL")
                             End Using
@@ -510,6 +512,7 @@ Public Class frmMain
             Else
                 WriteToDebug("The Client is not connected", "NORMAL")
             End If
+            sftpclient.Dispose()
 
         Catch ex As Exception
             UpdateStatus("There was a problem:" & ex.Message)
@@ -698,6 +701,7 @@ Public Class frmMain
             Else
                 WriteToDebug("The Client is not connected", "NORMAL")
             End If
+            sftpclient.Dispose()
 
         Catch ex As Exception
             UpdateStatus("There was a problem:" & ex.Message)

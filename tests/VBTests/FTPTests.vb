@@ -41,6 +41,11 @@ Public Class FTPTests
         Tick(f, "tmrMainChat")
     End Sub
 
+    ''' <summary>Connections open on this machine to the sFTP server.</summary>
+    Private Function SftpSessions() As Integer
+        Return Net.NetworkInformation.IPGlobalProperties.GetIPGlobalProperties().GetActiveTcpConnections().Count(Function(c) c.RemoteEndPoint.Port = 2222 AndAlso c.State = Net.NetworkInformation.TcpState.Established)
+    End Function
+
     Private Function Cdr(name As String) As String
         Return File.ReadAllText(Path.Combine(Folder, "CDR", name))
     End Function
@@ -124,10 +129,31 @@ Public Class FTPTests
                        CollectionTick(f)
                        Assert.Equal({"new.csv"}, Directory.GetFiles(Path.Combine(Folder, "CDR")).Select(Function(p) Path.GetFileName(p)).ToArray())
                        Assert.Equal(File.GetLastWriteTime("/srv/sftp/new.csv").ToString("yyyy-MM-dd HH:mm:ss"), ReadFile("w_sFTP_Lastid.tis"))
+                       Assert.True(PumpUntil(Function() SftpSessions() = 0))
                        ' The next run starts from the saved time: nothing new.
                        File.Delete(Path.Combine(Folder, "CDR", "new.csv"))
                        CollectionTick(f)
                        Assert.Empty(Directory.GetFiles(Path.Combine(Folder, "CDR")))
+                   End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SftpRoutineTakesEveryNewFileWhateverTheListingOrder()
+        SftpSettings(1)
+        For Each name In {"n1.csv", "n2.csv", "n3.csv"}
+            ServerFile("/srv/sftp", name, name)
+        Next
+        ' The server lists in directory order: the first listed is made the newest.
+        Dim listed = Directory.GetFiles("/srv/sftp")
+        For i = 0 To listed.Length - 1
+            File.SetLastWriteTime(listed(i), Now.AddMinutes(-10 * (i + 1)))
+        Next
+        WriteFile("w_db_DatabaseCDR.tis", "previous not taken")
+        OnUiThread(Sub()
+                       Dim f = StartMain(Program)
+                       CollectionTick(f)
+                       Assert.Equal(3, Directory.GetFiles(Path.Combine(Folder, "CDR")).Length)
+                       Assert.Equal(File.GetLastWriteTime(listed(0)).ToString("yyyy-MM-dd HH:mm:ss"), ReadFile("w_sFTP_Lastid.tis"))
                    End Sub)
     End Sub
 
@@ -144,6 +170,7 @@ Public Class FTPTests
                        Assert.Equal({"fresh.csv"}, Directory.GetFiles(Path.Combine(Folder, "CDR")).Select(Function(p) Path.GetFileName(p)).ToArray())
                        Dim listing = ReadFile("PBX_LastDirectoryListing.txt").Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
                        Assert.Equal({"fresh.csv", "seen.csv"}, listing.OrderBy(Function(x) x).ToArray())
+                       Assert.True(PumpUntil(Function() SftpSessions() = 0))
                    End Sub)
     End Sub
 
