@@ -201,6 +201,7 @@ namespace CalteRen
                 if (Operators.CompareString(entered.ToUpper(), "<SUPPORT_PASSWORD>", false) == 0)
                 {
                     SuperToolStripMenuItem.Visible = true;
+                    SuperToolStripMenuItem.Enabled = true;
                     SettingsToolStripMenuItem.Enabled = true;
                     TheConnection.BRARERIX_Password = DateAndTime.Now;
                 }
@@ -283,6 +284,7 @@ namespace CalteRen
                     Exception evert = ex;
                     // We haven't got any data this run
                     UpdateScreenText("Problem getting data from MyPBX - Table Check" + "\r\n" + "Full Exception -> " + evert.Message, true);
+                    myConnection.Close();
                     ProjectData.ClearProjectError();
                     // On a connection failure the current table name is kept.
                     return;
@@ -640,7 +642,8 @@ namespace CalteRen
 
                             try
                             {
-                                My.MyProject.Computer.FileSystem.DeleteFile(Application.StartupPath + "\\man_dbtofile.tmp");
+                                if (My.MyProject.Computer.FileSystem.FileExists(Application.StartupPath + "\\man_dbtofile.tmp") == true)
+                                    My.MyProject.Computer.FileSystem.DeleteFile(Application.StartupPath + "\\man_dbtofile.tmp");
                             }
                             catch (Exception ex3)
                             {

@@ -161,6 +161,11 @@ namespace CalteRen.Tests
                 Assert.False(super.Visible);
                 EnterPassword(f, "<support_password>");
                 Assert.True(super.Visible);
+                // Used once, Super is hidden until the support password is given again.
+                Answering(super.PerformClick, d => d.Close());
+                Assert.False(super.Visible);
+                EnterPassword(f, "<support_password>");
+                Assert.True(super.Visible && super.Enabled);
                 // Shown again, the box starts empty, and closed without OK it counts as a wrong password. Each
                 // showing is disposed after it (.NET runs a kept dialog's Load only once).
                 frmPassword asked = null;
