@@ -14,7 +14,7 @@ Serves HTTPS on 127.0.0.1:443, the port of the URLs the code calls, for every na
   conversationStart within the posted interval, by paging; {"totalHits":N} past the end), "phoneCalls"
   (/uapi/phoneCalls/@me/@all/@history: published after startDate, as "entry" after "paging"), "getPstnCalls"
   and "getDirectRoutingCalls" (/beta/communications/callRecords/...(fromDateTime=..,toDateTime=..): startDateTime
-  within the two).
+  within the two, two a page by $skip, each page but the last with an @odata.nextLink to the next).
 Prints "listening", then one line a request: METHOD PATH STATUS.
 """
 import base64
@@ -100,7 +100,11 @@ class Handler(BaseHTTPRequestHandler):
         calls = re.fullmatch(r"/beta/communications/callRecords/(\w+)\(fromDateTime=([^,]+),toDateTime=([^)]+)\)", path)
         if calls:
             found = [c for c in CALLS.get(calls[1], []) if when(calls[2]) <= when(c["startDateTime"]) <= when(calls[3])]
-            return self.send(200, {"@odata.context": GRAPH + "$metadata#Collection(callRecords)", "@odata.count": len(found), "value": found})
+            skip = int(query.get("$skip", ["0"])[0])
+            page = {"@odata.context": GRAPH + "$metadata#Collection(callRecords)", "@odata.count": len(found), "value": found[skip:skip + 2]}
+            if skip + 2 < len(found):
+                page["@odata.nextLink"] = GRAPH + path[len("/beta/"):] + "?$skip=" + str(skip + 2)
+            return self.send(200, page)
         self.send(404, {"error": "not found"})
 
     do_GET = do_POST = do_DELETE = handle_any

@@ -245,8 +245,11 @@ Partial Public Class frmMain
         tmpClient.Method = "POST"
         tmpClient.ContentType = "application/x-www-form-urlencoded"
         Try
-            Dim bytes() As Byte = System.Text.Encoding.ASCII.GetBytes("client_id=" & gbl_clientID & "&client_secret=" & gbl_Password & "&grant_type=client_credentials")
-            tmpClient.GetRequestStream().Write(bytes, 0, bytes.Length)
+            ' The secret is form-encoded, as it may hold "+", "&" or "=".
+            Dim bytes() As Byte = System.Text.Encoding.ASCII.GetBytes("client_id=" & gbl_clientID & "&client_secret=" & System.Net.WebUtility.UrlEncode(gbl_Password) & "&grant_type=client_credentials")
+            Using tmpRequestStream As System.IO.Stream = tmpClient.GetRequestStream()
+                tmpRequestStream.Write(bytes, 0, bytes.Length)
+            End Using
             Dim tmpRespose As System.Net.WebResponse = tmpClient.GetResponse
             Dim tmpReader As New System.IO.StreamReader(tmpRespose.GetResponseStream, System.Text.Encoding.Default)
             Dim tmpRtnString As String = tmpReader.ReadToEnd().Replace("""", "").Replace("{", "").Replace("}", "")
@@ -367,10 +370,12 @@ Partial Public Class frmMain
 
 		Dim tmpPostData As String = ""
 		' Client credentials grant. The .default scope asks for the application permissions
-		' granted to gbl_clientID.
-		tmpPostData = "client_id=" & tmpClientID & "&scope=https://graph.microsoft.com/.default&client_secret=" & gbl_Password & "&grant_type=client_credentials"
+		' granted to gbl_clientID. The secret is form-encoded, as it may hold "+", "&" or "=".
+		tmpPostData = "client_id=" & tmpClientID & "&scope=https://graph.microsoft.com/.default&client_secret=" & System.Net.WebUtility.UrlEncode(gbl_Password) & "&grant_type=client_credentials"
 		Dim bytes() As Byte = System.Text.Encoding.ASCII.GetBytes(tmpPostData)
-		tmpClient.GetRequestStream().Write(bytes, 0, bytes.Length)
+		Using tmpRequestStream As System.IO.Stream = tmpClient.GetRequestStream()
+			tmpRequestStream.Write(bytes, 0, bytes.Length)
+		End Using
 
 		WriteToDebug("R14_1 (002)- Setup HTTP Request", "NORMAL")
 		If gbl_MustUseCertAuth = "YES" Then
@@ -472,6 +477,8 @@ Partial Public Class frmMain
 				End If
 			Catch ex As Exception
 				WriteToDebug("R14_2(002b) - PROB=" & ex.Message, "NORMAL")
+				' A failed request ends the list rather than asking for the same page again.
+				tmpDone = True
 
 			End Try
 		End While
@@ -681,13 +688,15 @@ Partial Public Class frmMain
 		Dim tmpCounter As Integer = 1
 
 		Dim tmpConnectStr As String = ""
+		Dim tmpConnectStr_NextLink As String = ""
 
 		'---> Need to loop to this process in case more than one call is needed to download all recs.
 
 		While tmpDone = False
 			' Dates only, so the window covers whole days, from the day before the last collection
-			' through today.
+			' through today. Later pages use the @odata.nextLink of the page before.
 			tmpConnectStr = "https://graph.microsoft.com/beta/communications/callRecords/getPstnCalls(fromDateTime=" & gblLastCollectedValue_Routine14.AddDays(-1).ToString("yyyy-MM-dd") & ",toDateTime=" & Now.ToString("yyyy-MM-dd") & ")?$skip=0"
+			If tmpConnectStr_NextLink <> "" Then tmpConnectStr = tmpConnectStr_NextLink
 			WriteToDebug("R14_3 (001a)- tmpConnectStr=" & tmpConnectStr, "NORMAL")
 
 			Dim tmpClient As System.Net.HttpWebRequest = System.Net.HttpWebRequest.Create(New Uri(tmpConnectStr))
@@ -723,14 +732,15 @@ Partial Public Class frmMain
 
 
 				Dim CheckForEmptySetString As String = "[]"
-				' The body counts as empty when it contains "[]" anywhere. Either way, one
-				' successful response ends the loop.
+				' The body counts as empty when it contains "[]" anywhere. A page with data that
+				' names a next page (@odata.nextLink) is followed by it; any other ends the loop.
 				If tmpRtnString.Contains(CheckForEmptySetString) = False Then
 					WriteToDebug("R11_3 - Got Some Data", "NORMAL")
 					ProcessDataForRountine_14PSTN(tmpRtnString)
 
 					WriteToDebug("R14_3 - Done Breaking up data", "NORMAL")
-					tmpDone = True
+					tmpDone = Not tmpRtnString.Contains("odata.nextLink")
+					If Not tmpDone Then tmpConnectStr_NextLink = keep_from_start_to_marker(Mid(tmpRtnString, tmpRtnString.IndexOf("odata.nextLink") + 18), """")
 				Else
 					tmpDone = True
 					WriteToDebug("R14_3 - Empty Data set", "NORMAL")
@@ -738,6 +748,9 @@ Partial Public Class frmMain
 
 				WriteToDebug("R14_3 (004)- Done Evalulating", "NORMAL")
 			Catch ex As Exception
+				' A failed request ends the loop rather than sending it again.
+				WriteToDebug("R14_3 - PROB=" & ex.Message, "NORMAL")
+				tmpDone = True
 			End Try
 		End While
 
@@ -750,13 +763,15 @@ Partial Public Class frmMain
 		Dim tmpCounter As Integer = 1
 
 		Dim tmpConnectStr As String = ""
+		Dim tmpConnectStr_NextLink As String = ""
 
 		'---> Need to loop to this process in case more than one call is needed to download all recs.
 
 		While tmpDone = False
 			' Dates only, so the window covers whole days, from the day before the last collection
-			' through today.
+			' through today. Later pages use the @odata.nextLink of the page before.
 			tmpConnectStr = "https://graph.microsoft.com/beta/communications/callRecords/getDirectRoutingCalls(fromDateTime=" & gblLastCollectedValue_Routine14.AddDays(-1).ToString("yyyy-MM-dd") & ",toDateTime=" & Now.ToString("yyyy-MM-dd") & ")?$skip=0"
+			If tmpConnectStr_NextLink <> "" Then tmpConnectStr = tmpConnectStr_NextLink
 			WriteToDebug("R14_4 (001a)- tmpConnectStr=" & tmpConnectStr, "NORMAL")
 
 			Dim tmpClient As System.Net.HttpWebRequest = System.Net.HttpWebRequest.Create(New Uri(tmpConnectStr))
@@ -792,14 +807,15 @@ Partial Public Class frmMain
 
 
 				Dim CheckForEmptySetString As String = "[]"
-				' The body counts as empty when it contains "[]" anywhere. Either way, one
-				' successful response ends the loop.
+				' The body counts as empty when it contains "[]" anywhere. A page with data that
+				' names a next page (@odata.nextLink) is followed by it; any other ends the loop.
 				If tmpRtnString.Contains(CheckForEmptySetString) = False Then
 					WriteToDebug("R11_4 - Got Some Data", "NORMAL")
 					ProcessDataForRountine_14PSTN(tmpRtnString)
 
 					WriteToDebug("R14_4 - Done Breaking up data", "NORMAL")
-					tmpDone = True
+					tmpDone = Not tmpRtnString.Contains("odata.nextLink")
+					If Not tmpDone Then tmpConnectStr_NextLink = keep_from_start_to_marker(Mid(tmpRtnString, tmpRtnString.IndexOf("odata.nextLink") + 18), """")
 				Else
 					tmpDone = True
 					WriteToDebug("R14_4 - Empty Data set", "NORMAL")
@@ -807,6 +823,9 @@ Partial Public Class frmMain
 
 				WriteToDebug("R14_4 (004)- Done Evalulating", "NORMAL")
 			Catch ex As Exception
+				' A failed request ends the loop rather than sending it again.
+				WriteToDebug("R14_4 - PROB=" & ex.Message, "NORMAL")
+				tmpDone = True
 			End Try
 		End While
 

@@ -158,9 +158,12 @@ Partial Public Class frmMain
                 DisplayName = ""
             End Try
         Else
-            ' This write is outside any Try. If the folder cannot be written, the exception leaves
-            ' the method before the remaining settings are read.
-            System.IO.File.WriteAllText("DisplayName.txt", "HTTP")
+            ' A folder that cannot be written leaves no file, and the remaining settings are
+            ' still read.
+            Try
+                System.IO.File.WriteAllText("DisplayName.txt", "HTTP")
+            Catch ex As Exception
+            End Try
         End If
         ' On the run that creates DisplayName.txt, DisplayName is still empty. The title stays at
         ' Gbl_TheMainHeading_Version until the next start.
@@ -239,15 +242,13 @@ Partial Public Class frmMain
                         Dim strLine As String
                         strLine = reader.ReadLine
 
-                        ' A line must hold exactly one "|" to be kept. A record that itself
-                        ' contains "|" splits into three or more parts and is skipped silently, as
-                        ' is a line with no separator.
+                        ' A line must hold exactly one "|" and a date before it to be kept. A
+                        ' record that itself contains "|" splits into three or more parts and is
+                        ' skipped silently, as is a line with no separator or a date that does
+                        ' not parse.
                         Dim SplitData() As String = strLine.Split(CChar("|"))
-                        If SplitData.Count = 2 Then
+                        If SplitData.Count = 2 AndAlso IsDate(SplitData(0)) Then
                             Dim NewCheckData As New DuplicateChecking
-                            ' If CDate cannot parse the date, the exception goes to the outer
-                            ' Catch. The load then ends with the lists filled only up to that line
-                            ' and left unsorted.
                             NewCheckData.DateAdded = CDate(SplitData(0))
                             NewCheckData.CompleteRec = SplitData(1)
                             Checklist_Working_R2.Add(NewCheckData)
@@ -675,8 +676,8 @@ Partial Public Class frmMain
                         ReadFile = Now.ToString("yyyy-MM-dd HH:mm:ss")
                     End If
                     gblLastCollectedValue = DateTime.ParseExact(ReadFile, "yyyy-MM-dd HH:mm:ss", Nothing)
-                    If gblLastCollectedValue_Routine9 < Now.AddYears(-5) Then
-                        gblLastCollectedValue_Routine9 = Now.AddHours(-12)
+                    If gblLastCollectedValue < Now.AddYears(-5) Then
+                        gblLastCollectedValue = Now.AddHours(-12)
                         WriteToDebug("R9 2 - DateTime corrected", "NORMAL")
                     End If
                 Catch ex As Exception

@@ -67,8 +67,7 @@ Partial Public Class frmMain
 
             End If
 
-            ' An exception leaves tmpPageCounter and NothingMoreToCollect as they are, so the same
-            ' page is requested again.
+            ' An exception is logged and ends the list, so no page is requested again.
             Try
                 Dim myResp As WebResponse = myClient.GetResponse
                 Dim myResponse As Stream = myResp.GetResponseStream
@@ -99,6 +98,7 @@ Partial Public Class frmMain
 
             Catch ex As Exception
                 WriteToDebug("R10_2(002b) - PROB=" & ex.Message, "NORMAL")
+                NothingMoreToCollect = True
             End Try
         End While
         WriteToDebug("End Routine 10_2(000)", "NORMAL")
@@ -142,9 +142,10 @@ Partial Public Class frmMain
             WriteToDebug("R10_3 (001d) - Headers Added", "NORMAL")
             Dim postData As String = ""
             ' Relative path, resolved against the working directory rather than
-            ' Application.StartupPath. When present, its content is sent unchanged on every pass,
-            ' so tmpPageCounter never reaches the body.
+            ' Application.StartupPath. When present, its content is sent unchanged, so
+            ' tmpPageCounter never reaches the body and it is posted once a run.
             If My.Computer.FileSystem.FileExists("W_db_Specify.tis") Then
+                NothingMoreToCollect = True
                 Try
                     postData = My.Computer.FileSystem.ReadAllText("W_db_Specify.tis")
                 Catch ex As Exception
@@ -163,7 +164,9 @@ Partial Public Class frmMain
             End If
             ' The body is ASCII-encoded, so non-ASCII characters from W_db_Specify.tis become "?".
             Dim bytePostData As Byte() = ASCIIEncoding.ASCII.GetBytes(postData)
-            myClient.GetRequestStream.Write(bytePostData, 0, bytePostData.Length)
+            Using myRequestStream As Stream = myClient.GetRequestStream
+                myRequestStream.Write(bytePostData, 0, bytePostData.Length)
+            End Using
             WriteToDebug("R10_3 (002)- Setup HTTP Request", "NORMAL")
 
             If gbl_MustUseCertAuth = "YES" Then
@@ -182,8 +185,7 @@ Partial Public Class frmMain
             End If
 
 
-            ' An exception is swallowed without logging and leaves tmpPageCounter unchanged, so
-            ' the same page is posted again on the next pass.
+            ' An exception is logged and ends the paging, so no page is posted again.
             Try
                 Dim myResp As WebResponse = myClient.GetResponse
                 Dim myResponse As Stream = myResp.GetResponseStream
@@ -218,7 +220,8 @@ Partial Public Class frmMain
                 WriteToDebug("R10_3 (004)- Done Evalulating", "NORMAL")
 
             Catch ex As Exception
-
+                WriteToDebug("R10_3 - PROB=" & ex.Message, "NORMAL")
+                NothingMoreToCollect = True
             End Try
         End While
 
@@ -617,12 +620,12 @@ Partial Public Class frmMain
             End If
 
             If tmpMediaType = "NA" Then
-                ReturnMessage = ReturnMessage & "mediaType:NA$"
+                ReturnMessage = ReturnMessage & "$mediaType:NA$"
             Else
                 ReturnMessage = ReturnMessage & "$" & tmpMediaType & "$"
             End If
-            ' Reduces a chat record to the bare marker, which ProcessDataForRountine_10 discards
-            ' when nothing else is appended below.
+            ' Reduces a chat record to the bare marker, which ProcessDataForRountine_10 discards,
+            ' so no sessionDnis is appended to it below.
             If ReturnMessage.Contains("mediaType:chat") Then
                 ReturnMessage = "conversationEnd"
             End If
@@ -630,7 +633,7 @@ Partial Public Class frmMain
 
             ' Only the last sessionDnis in the record is kept. It follows the "$" that closes the
             ' media type field.
-            If LineToProcess.Contains("sessionDnis") Then
+            If LineToProcess.Contains("sessionDnis") And ReturnMessage <> "conversationEnd" Then
                 'Get last 
                 Dim FinalInstanceIndex As Integer = LineToProcess.LastIndexOf("sessionDnis")
                 Dim tmpSessionDnis As String = ""
@@ -789,7 +792,9 @@ Partial Public Class frmMain
         myClient.Headers.Add("Authorization", "Basic " & EncodeString)
         Try
             Dim bytePostData As Byte() = ASCIIEncoding.ASCII.GetBytes("grant_type=client_credentials")
-            myClient.GetRequestStream.Write(bytePostData, 0, bytePostData.Length)
+            Using myRequestStream As Stream = myClient.GetRequestStream
+                myRequestStream.Write(bytePostData, 0, bytePostData.Length)
+            End Using
             Dim myResp As WebResponse = myClient.GetResponse
             Dim readStream As New StreamReader(myResp.GetResponseStream, Encoding.Default)
             Dim DataFromService As String = readStream.ReadToEnd().Replace("""", "").Replace("{", "").Replace("}", "")

@@ -61,14 +61,18 @@ Public Class HTTPTests
                        Menu(f, "PasswordToolStripMenuItem").PerformClick()
                        Assert.True(Menu(f, "SettingsToolStripMenuItem").Enabled)
                        Assert.False(Menu(f, "SuperToolStripMenuItem").Visible)
+                       ' A protocol chosen in an earlier run is shown, so choosing another replaces its file.
+                       WriteFile("HTTP_TLS.txt", "")
                        AnswerDialogs(Password("!support"), Sub(s)
                                                               FindControls(Of CheckBox)(s).First(Function(c) c.Name = "chkBoxSuper5").Checked = True
+                                                              FindControls(Of RadioButton)(s).First(Function(c) c.Name = "radSuper3").Checked = True
                                                               s.Close()
                                                           End Sub)
                        Menu(f, "PasswordToolStripMenuItem").PerformClick()
                        Assert.True(Menu(f, "SuperToolStripMenuItem").Visible)
                        Menu(f, "SuperToolStripMenuItem").PerformClick()
                        Assert.True(Exists("usedebug.tis"))
+                       Assert.Equal({"HTTP_TLS12.txt"}, Directory.GetFiles(Folder, "HTTP_*.txt").Select(Function(p) Path.GetFileName(p)).ToArray())
                    End Sub)
     End Sub
 
@@ -159,26 +163,31 @@ Public Class HTTPTests
     End Function
 
     ''' <summary>
-    ''' A cloud routine's settings (client id "client", or "user" for routine 10, secret "secret"), the LCU beside
-    ''' the program, one run an hour, and the stand-in serving these users and calls.
+    ''' A cloud routine's settings (client id "client", or "user" for routine 10, and a secret holding characters a
+    ''' form body must encode), the LCU beside the program, one run an hour, and the stand-in serving these users and calls.
     ''' </summary>
     Private Function Cloud(type As Integer, users As String, calls As String) As StubProcess
         Settings(type)
+        WriteFile("PBX_Password.txt", "se+c&r=et")
         WriteFile("PBX_ClientID.txt", "client")
         WriteFile("PBX_Interval.txt", "3600")
         WriteFile("DHS_LCU.exe", "")
-        Return New StubProcess("stubs/cloud_api_server.py", If(type = 10, "user", "client") & " secret " & Data(users) & " " & Data(calls))
+        Return New StubProcess("stubs/cloud_api_server.py", If(type = 10, "user", "client") & " se+c&r=et " & Data(users) & " " & Data(calls))
     End Function
 
     Private Function Records(name As String) As String()
         Return ReadFile(name).Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
     End Function
 
-    <Fact>
-    Public Sub Routine10CollectsTheDaysConversationsWithExtensionsOnceAndEndsItsToken()
-        Dim conversation = Function(id As String, hoursAgo As String, agent As String) "{'conversationEnd':'{h-" & hoursAgo & "}','conversationId':'" & id & "','conversationStart':'{h-" & hoursAgo & "}','participants':[" &
+    ''' <summary>A routine 10 conversation of a customer and an agent, for the stand-in's data.</summary>
+    Private Function Conversation(id As String, hoursAgo As String, agent As String) As String
+        Return "{'conversationEnd':'{h-" & hoursAgo & "}','conversationId':'" & id & "','conversationStart':'{h-" & hoursAgo & "}','participants':[" &
             "{'purpose':'customer','sessions':[{'ani':'tel:+3531800" & hoursAgo & "','direction':'inbound','dnis':'tel:+35312000000','mediaType':'voice','segments':1}]}," &
             "{'userId':'" & agent & "','purpose':'agent','sessions':[{'direction':'inbound','mediaType':'voice','sessionDnis':'tel:+35312000000','segments':1}]}]}"
+    End Function
+
+    <Fact>
+    Public Sub Routine10CollectsTheDaysConversationsWithExtensionsOnceAndEndsItsToken()
         Using server = Cloud(10, "[{'id':'u-1','name':'Ann Lee','addresses':[{'extension':'1001'}]},{'id':'u-2','name':'Bob Ray','addresses':[{'extension':'1002'}]}]",
                              "{'conversations':[" & conversation("c-1", "2", "u-1") & "," & conversation("c-2", "1", "u-2") & "," & conversation("c-old", "30", "u-1") & "]}")
             OnUiThread(Sub()
@@ -214,6 +223,29 @@ Public Class HTTPTests
                    End Sub)
     End Sub
 
+    ''' <summary>
+    ''' The page loops of routines 10 and 14 end on a failed request (a token the cloud does not know), and routine
+    ''' 10 posts the query of W_db_Specify.tis once. Run off the UI thread, which a loop that never ends would hold.
+    ''' </summary>
+    <Fact>
+    Public Sub PageLoopsEndOnAFailedRequestAndASpecifiedQueryIsPostedOnce()
+        Using server = Cloud(10, "[]", "{'conversations':[" & Conversation("c-1", "2", "u-1") & "]}")
+            OnUiThread(Sub()
+                           Dim f = DefaultForm(Program, "frmMain")
+                           Invoke(f, "ReadFilesIntoGbl")
+                           SetField(f, "gblLastCollectedValue_Routine14", Now)
+                           Dim ends = Function(routine As String, token As String) Threading.Tasks.Task.Run(Sub() Invoke(f, routine, token)).Wait(20000)
+                           For Each routine In {"GetRoutine10_UsersList", "GetRoutine10_Data", "GetRoutine14_UsersList", "GetRoutine14_DataPSTN", "GetRoutine14_DataDirect"}
+                               Assert.True(ends(routine, "ended"), routine)
+                           Next
+                           WriteFile("W_db_Specify.tis", File.ReadAllText(Data("{'interval':'{h-24}/{h-0}','paging':{'pageSize':100,'pageNumber':1}}")))
+                           Assert.True(ends("GetRoutine10_Data", CStr(Invoke(f, "GetRoutine10_Token"))))
+                           Assert.True(PumpUntil(Function() server.Count("POST /api/v2/analytics/conversations/details/query 200") = 1))
+                           Assert.Single(Records("w_db_DatabaseCDR.tmp"))
+                       End Sub)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub Routine13PrefixesEachEndpointAndResumesAfterTheLastCall()
         Dim phoneCall = Function(id As String, hoursAgo As String, endpoints As String) "{'id':'" & id & "','published':'{h-" & hoursAgo & "}+00:00','ownerId':'7','ownerName':'Ann','phoneCallView':[" &
@@ -245,9 +277,10 @@ Public Class HTTPTests
             "'onPremisesExtensionAttributes':{'extensionAttribute1':'" & extension & "'},'mail':'x@example.com'}"
         Dim pstn = Function(id As String, userId As String, daysAgo As String) "{'id':'" & id & "','callId':'call-" & id & "','userId':'" & userId & "','userPrincipalName':'x@example.com','userDisplayName':'X'," &
             "'startDateTime':'{d-" & daysAgo & "}Z','duration':120,'callType':'user_out','calleeNumber':'+353180000" & daysAgo & "','callerNumber':'+35312000201'}"
+        Dim direct = Function(id As String) "{'id':'" & id & "','userId':'" & bob & "','startDateTime':'{d-1}Z','duration':60,'callType':'ByotIn','successfulCall':true,'callerNumber':'+35318000004'}"
         Using server = Cloud(14, "[" & user(ann, "Ann Lee", "MAN201MAN") & "," & user(bob, "Bob Ray", "MAN202MAN") & "," & user("22222222-bbbb-4000-8000-000000000003", "Carol Day", "none") & "]",
-                             "{'getPstnCalls':[" & pstn("p-1", ann, "1") & "," & pstn("p-2", "99999999-bbbb-4000-8000-000000000009", "1") & "," & pstn("p-old", ann, "6") & "]," &
-                             "'getDirectRoutingCalls':[{'id':'d-1','userId':'" & bob & "','startDateTime':'{d-1}Z','duration':60,'callType':'ByotIn','successfulCall':true,'callerNumber':'+35318000004'}]}")
+                             "{'getPstnCalls':[" & pstn("p-1", ann, "1") & "," & pstn("p-2", "99999999-bbbb-4000-8000-000000000009", "1") & "," & pstn("p-old", ann, "6") & "," & pstn("p-3", bob, "1") & "]," &
+                             "'getDirectRoutingCalls':[" & direct("d-1") & "," & direct("d-2") & "," & direct("d-3") & "]}")
             OnUiThread(Sub()
                            Dim f = StartMain(Program)
                            Assert.True(PumpUntil(Function() Exists("LastData.tis"), 60000))
@@ -257,15 +290,18 @@ Public Class HTTPTests
                            Assert.Contains(",Carol Day" & Space(21) & ",""E3""" & Space(11) & ",9999,", ReadFile(Path.Combine("USER_LIST", "Bad_User_List.txt")))
                            Assert.Equal("202", ReadFile(Path.Combine("USERS", bob.Replace("-", " ") & ".txt")))
                            Dim found = Records("w_db_DatabaseCDR.tmp")
-                           Assert.Equal(3, found.Length)
+                           Assert.Equal(6, found.Length)
                            Assert.StartsWith("PSTN,201,callType:user_out,startDateTime:" & Today.AddDays(-1).ToString("yyyy-MM-dd") & "T12:00:00Z,duration:120,calleeNumber:+3531800001,", found(0))
                            Assert.StartsWith("PSTN,Ext not found,", found(1))
-                           Assert.StartsWith("PSTN,202,callType:ByotIn,", found(2))
-                           Assert.EndsWith(",id:d-1,userPrincipalName:,userDisplayName:,successfulCall:true," & bob.Replace("-", " ") & ",", found(2))
+                           ' Two calls a page: each list's second page comes from the first's @odata.nextLink.
+                           Assert.StartsWith("PSTN,202,callType:user_out,", found(2))
+                           Assert.StartsWith("PSTN,202,callType:ByotIn,", found(3))
+                           Assert.EndsWith(",id:d-1,userPrincipalName:,userDisplayName:,successfulCall:true," & bob.Replace("-", " ") & ",", found(3))
+                           Assert.Contains(",id:d-3,", found(5))
                            Tick(f, "tmrMainChat")
                            Assert.False(Exists("w_db_DatabaseCDR.tmp"))
                            ' What routine 14 collects is what it saves.
-                           Assert.Equal(3, Records("LastData.tis").Length)
+                           Assert.Equal(6, Records("LastData.tis").Length)
                            WriteFile("PBX_Password.txt", "wrong")
                            WriteFile("usedebug.tis", "")
                            Invoke(f, "ReadFilesIntoGbl")

@@ -188,7 +188,7 @@ Public Module UI
     ''' <summary>Empties the shared working folder of every program's settings and data files.</summary>
     Public Sub CleanFolder()
         Directory.SetCurrentDirectory(Folder)
-        For Each pattern In {"PBX_*.txt", "*.tis", "*.wes", "*.brarerix", "*.tmp", "*.tra", "DHS_LCU.exe", "records.txt", "CHECKING.txt", "DisconnectionLog.txt", "DisplayName.txt", "UnusedData.txt", "*Log*.txt", "Bulk*.txt", "DelayUpload.txt"}
+        For Each pattern In {"PBX_*.txt", "*.tis", "*.wes", "*.brarerix", "*.tmp", "*.tra", "DHS_LCU.exe", "records.txt", "CHECKING.txt", "DisconnectionLog.txt", "DisplayName.txt", "UnusedData.txt", "*Log*.txt", "Bulk*.txt", "DelayUpload.txt", "HTTP_*.txt"}
             For Each f In Directory.GetFiles(Folder, pattern)
                 File.Delete(f)
             Next
