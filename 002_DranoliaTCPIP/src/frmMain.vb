@@ -297,11 +297,12 @@ Public Class frmMain
 
     End Sub
     Private Sub Routine1(WorkingString As String)
-        ' The welcome text marks the session live. It is blanked so it is never appended to a
-        ' record.
+        ' The welcome text marks the session live, and the sending tick leaves the 10 s pace of
+        ' reconnecting. It is blanked so it is never appended to a record.
         If WorkingString.Contains("Welcome") Then
             gbl_IamConnected = True
             MustGetNextRec = True
+            tmrCheckSending.Interval = 500
             WorkingString = ""
         End If
 
