@@ -17,7 +17,7 @@ Public Class frmSuper
         If File.Exists("usedebug.tis") = True Then chkBoxSuper5.Checked = True
         If File.Exists("ExtTimeout.tis") = True Then chkBoxSuper6.Checked = True
         If File.Exists("MULTI_TENANT.txt") = True Then chkBoxSuper7.Checked = True
-        ' The protocol chosen before, so choosing another deletes its file.
+        ' The protocol chosen before is shown, so choosing another deletes its file.
         If File.Exists("HTTP_TLS.txt") = True Then radSuper1.Checked = True
         If File.Exists("HTTP_TLS11.txt") = True Then radSuper2.Checked = True
         If File.Exists("HTTP_TLS12.txt") = True Then radSuper3.Checked = True
