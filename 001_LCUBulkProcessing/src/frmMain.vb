@@ -53,7 +53,7 @@ Public Class frmMain
                 Dim TempSNRead As String
                 TempSNRead = My.Computer.FileSystem.ReadAllText(Application.StartupPath + "\albedex_bb_key.tis", System.Text.Encoding.ASCII)
                 gbl_LCUSerialNumber = TempSNRead.ToUpper.TrimStart().TrimEnd()
-                gbl_LCUSerialNumber = Mid(TempSNRead, 1, 16).Trim()
+                gbl_LCUSerialNumber = Mid(gbl_LCUSerialNumber, 1, 16).Trim()
             End If
             If My.Computer.FileSystem.FileExists(Application.StartupPath + "\ftpuser.tis") Then
                 Dim UN As String = My.Computer.FileSystem.ReadAllText(Application.StartupPath + "\ftpuser.tis", System.Text.Encoding.ASCII)
