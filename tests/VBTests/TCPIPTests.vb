@@ -102,6 +102,23 @@ Public Class TCPIPTests
     End Sub
 
     <Fact>
+    Public Sub AnAcceptedSocketHearsWhatThePeerSentBeforeAHandlerWasAttached()
+        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        Using peer As New Net.Sockets.TcpClient()
+            peer.Connect(Net.IPAddress.Loopback, DirectCast(listener.LocalEndpoint, Net.IPEndPoint).Port)
+            peer.GetStream().Write(Text.Encoding.ASCII.GetBytes("Welcome"), 0, 7)
+            Dim accepted As New DranoliaTCPIP.BridaVia.Sockets.AsyncSocket(listener.AcceptSocket(), "1")
+            Threading.Thread.Sleep(500)
+            Dim heard As String = ""
+            AddHandler accepted.socketDataArrival, Sub(id, data) heard &= data
+            Assert.True(ProgramProcess.WaitFor(Function() heard = "Welcome", 5000))
+            accepted.Close()
+        End Using
+        listener.Stop()
+    End Sub
+
+    <Fact>
     Public Sub FirstStartAsksForSettingsThenReadsThemBackAndConnects()
         Using pbx As New StubProcess("stubs/pbx_cdr_server.py", "23999 /dev/null")
             OnUiThread(Sub()

@@ -11,9 +11,26 @@ Public Class AsyncSocket
     Private m_SocketID As String
     Private m_tmpSocket As Net.Sockets.Socket
     Private m_recBuffer As String
+    Private m_waitingState As StateObject
+    Private m_dataArrival As socketDataArrivalHandler
 
+    Delegate Sub socketDataArrivalHandler(ByVal SocketID As String, ByVal SocketData As String)
     Event socketDisconnected(ByVal SocketID As String)
-    Event socketDataArrival(ByVal SocketID As String, ByVal SocketData As String)
+    ' An accepted socket starts receiving when the first handler is attached, so no data arrives unheard.
+    Custom Event socketDataArrival As socketDataArrivalHandler
+        AddHandler(ByVal value As socketDataArrivalHandler)
+            m_dataArrival = CType([Delegate].Combine(m_dataArrival, value), socketDataArrivalHandler)
+            Dim state As StateObject = m_waitingState
+            m_waitingState = Nothing
+            If state IsNot Nothing Then state.WorkSocket.BeginReceive(state.Buffer, 0, state.BufferSize, 0, New AsyncCallback(AddressOf onDataArrival), state)
+        End AddHandler
+        RemoveHandler(ByVal value As socketDataArrivalHandler)
+            m_dataArrival = CType([Delegate].Remove(m_dataArrival, value), socketDataArrivalHandler)
+        End RemoveHandler
+        RaiseEvent(ByVal SocketID As String, ByVal SocketData As String)
+            If m_dataArrival IsNot Nothing Then m_dataArrival(SocketID, SocketData)
+        End RaiseEvent
+    End Event
     Event socketConnected(ByVal SocketID As String)
 
     Public Sub New(ByVal tmp_Socket As System.Net.Sockets.Socket, ByVal tmp_SocketID As String)
@@ -22,9 +39,8 @@ Public Class AsyncSocket
         Dim workSocket As Net.Sockets.Socket = tmp_Socket
         Dim state As New StateObject
         state.WorkSocket = workSocket
-        ' Receiving starts here, so data can arrive before the caller attaches handlers, and early
-        ' events may be missed.
-        workSocket.BeginReceive(state.Buffer, 0, state.BufferSize, 0, New AsyncCallback(AddressOf onDataArrival), state)
+        ' Receiving waits for the first socketDataArrival handler.
+        m_waitingState = state
     End Sub
 
     Public Sub New()
