@@ -327,6 +327,7 @@ Public Class frmMain
 
             'Look at each file
             Dim tmpFileArray() As String = rdr.ReadToEnd.Split(vbCr)
+            rdr.Close()
             Dim tmpName As String = ""
 
             For Each file In tmpFileArray
@@ -401,7 +402,6 @@ Public Class frmMain
             ' CHECKING.txt is appended on every run, with "100" for a completed listing or "PROB:"
             ' and the message.
             My.Computer.FileSystem.WriteAllText("CHECKING.txt", "100" & vbCrLf, True)
-            rdr.Close()
         Catch ex As Exception
             UpdateStatus("There was a problem:" & ex.Message)
             My.Computer.FileSystem.WriteAllText("CHECKING.txt", "PROB:" & ex.Message & vbCrLf, True)
