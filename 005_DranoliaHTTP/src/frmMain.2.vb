@@ -228,6 +228,7 @@ Partial Public Class frmMain
                 ' so one more key and a character take the place of the list's closing bracket.
                 ProcessDataForRountine_13(Mid(tmpRtnString, 1, tmpRtnString.LastIndexOf("]")) & ",{""id"":""")
             Catch ex As Exception
+                TryCast(ex, System.Net.WebException)?.Response?.Close()
                 WriteToDebug("R13_2 - PROB=" & ex.Message, "NORMAL")
             End Try
         Else
@@ -257,6 +258,7 @@ Partial Public Class frmMain
             tmpRespose.Close()
             tmpToken = Mid(FindTextInCDR_R12("access_token", tmpRtnString), 14)
         Catch ex As Exception
+            TryCast(ex, System.Net.WebException)?.Response?.Close()
             WriteToDebug("R13_1 - PROB=" & ex.Message, "NORMAL")
             tmpToken = "PROB"
         End Try
@@ -415,6 +417,7 @@ Partial Public Class frmMain
 
 			WriteToDebug("R14_1 (004)- Done Evalulating", "NORMAL")
 		Catch ex As Exception
+			TryCast(ex, System.Net.WebException)?.Response?.Close()
 			WriteToDebug("R14_1 (004)- PROB=" & ex.Message, "NORMAL")
 
 			tmpToken = "PROB"
@@ -476,6 +479,7 @@ Partial Public Class frmMain
 					WriteToDebug("R14_2 (05)- No Valid Data", "NORMAL")
 				End If
 			Catch ex As Exception
+				TryCast(ex, System.Net.WebException)?.Response?.Close()
 				WriteToDebug("R14_2(002b) - PROB=" & ex.Message, "NORMAL")
 				' A failed request ends the list rather than asking for the same page again.
 				tmpDone = True
@@ -748,6 +752,7 @@ Partial Public Class frmMain
 
 				WriteToDebug("R14_3 (004)- Done Evalulating", "NORMAL")
 			Catch ex As Exception
+				TryCast(ex, System.Net.WebException)?.Response?.Close()
 				' A failed request ends the loop rather than sending it again.
 				WriteToDebug("R14_3 - PROB=" & ex.Message, "NORMAL")
 				tmpDone = True
@@ -823,6 +828,7 @@ Partial Public Class frmMain
 
 				WriteToDebug("R14_4 (004)- Done Evalulating", "NORMAL")
 			Catch ex As Exception
+				TryCast(ex, System.Net.WebException)?.Response?.Close()
 				' A failed request ends the loop rather than sending it again.
 				WriteToDebug("R14_4 - PROB=" & ex.Message, "NORMAL")
 				tmpDone = True

@@ -687,7 +687,8 @@ Partial Public Class frmMain
             Else
                 ' Nothing there, so put in a default value
                 gblLastCollectedValue = Now.AddDays(-1)
-                gblLastCollectedValue_Routine4 = Now.AddHours(-12)
+                ' The later assignment wins, so a missing file resumes from twelve hours back.
+                gblLastCollectedValue = Now.AddHours(-12)
                 WriteToDebug("Could not find the file", "NORMAL")
             End If
         End If

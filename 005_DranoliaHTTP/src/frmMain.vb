@@ -97,6 +97,7 @@ Partial Public Class frmMain
                 WriteToDebug("R10_2 (004)- Done Evalulating", "NORMAL")
 
             Catch ex As Exception
+                TryCast(ex, WebException)?.Response?.Close()
                 WriteToDebug("R10_2(002b) - PROB=" & ex.Message, "NORMAL")
                 NothingMoreToCollect = True
             End Try
@@ -220,6 +221,7 @@ Partial Public Class frmMain
                 WriteToDebug("R10_3 (004)- Done Evalulating", "NORMAL")
 
             Catch ex As Exception
+                TryCast(ex, WebException)?.Response?.Close()
                 WriteToDebug("R10_3 - PROB=" & ex.Message, "NORMAL")
                 NothingMoreToCollect = True
             End Try
@@ -755,6 +757,7 @@ Partial Public Class frmMain
             WriteToDebug("R10_4 (004)- Done Evalulating", "NORMAL")
 
         Catch ex As Exception
+            TryCast(ex, WebException)?.Response?.Close()
             ReturnMessage = "PROB"
         End Try
     End Sub
@@ -803,6 +806,7 @@ Partial Public Class frmMain
             ' FindTextInCDR_R12 gives "access_token:VALUE"; Mid from 14 skips the key.
             tmpToken = Mid(FindTextInCDR_R12("access_token", DataFromService), 14)
         Catch ex As Exception
+            TryCast(ex, WebException)?.Response?.Close()
             WriteToDebug("R10_1 - PROB=" & ex.Message, "NORMAL")
             tmpToken = "PROB"
         End Try
