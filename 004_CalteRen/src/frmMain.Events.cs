@@ -95,7 +95,6 @@ namespace CalteRen
             catch (Exception ex1)
             {
                 ProjectData.SetProjectError(ex1);
-                Exception ex = ex1;
                 ProjectData.ClearProjectError();
             }
             // Returns an empty string when the file is missing, empty or unreadable.
@@ -114,33 +113,30 @@ namespace CalteRen
                     if (Versioned.IsNumeric(extra))
                     {
                         My.MyProject.Computer.FileSystem.WriteAllText("w_db_Lastid.brarerix", TheConnection.LastCollectedValue, false, Encoding.ASCII);
-                        WriteToDebug("Last Unique id saved as " + TheConnection.LastCollectedValue.ToString());
+                        WriteToDebug("Last Unique id saved as " + TheConnection.LastCollectedValue);
                     }
                     else
                     {
-                        WriteToDebug("Last Unique id not saved as the first 4 were non-numeric.LastVal=" + TheConnection.LastCollectedValue.ToString());
+                        WriteToDebug("Last Unique id not saved as the first 4 were non-numeric.LastVal=" + TheConnection.LastCollectedValue);
                     }
                 }
                 catch (Exception ex)
                 {
                     ProjectData.SetProjectError(ex);
-                    var exm = ex;
-                    WriteToDebug("Last Unique id not saved EX=" + exm.Message + "LastVal=" + TheConnection.LastCollectedValue.ToString());
+                    WriteToDebug("Last Unique id not saved EX=" + ex.Message + "LastVal=" + TheConnection.LastCollectedValue);
                     ProjectData.ClearProjectError();
                 }
             }
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                var exm = ex;
                 try
                 {
-                    My.MyProject.Computer.FileSystem.WriteAllText(Application.StartupPath + "\\w_db_Lastid_DEBUG.txt", DateAndTime.Now.ToString("yyyy-MM-dd HH:mm:ss") + ": Could not write file. LastColValue=" + TheConnection.LastCollectedValue.ToString() + "   EX_Mess=" + exm.Message + "\r\n", true, Encoding.ASCII);
+                    My.MyProject.Computer.FileSystem.WriteAllText(Application.StartupPath + "\\w_db_Lastid_DEBUG.txt", DateAndTime.Now.ToString("yyyy-MM-dd HH:mm:ss") + ": Could not write file. LastColValue=" + TheConnection.LastCollectedValue + "   EX_Mess=" + ex.Message + "\r\n", true, Encoding.ASCII);
                 }
                 catch (Exception ex1)
                 {
                     ProjectData.SetProjectError(ex1);
-                    var exm1 = ex1;
                     ProjectData.ClearProjectError();
                 }
                 ProjectData.ClearProjectError();
@@ -154,12 +150,11 @@ namespace CalteRen
             Checklist_Working.Sort((x, y) => x.DateAdded.CompareTo(y.DateAdded));
             foreach (var item in Checklist_Working)
             {
-                var v = item;
                 // Any '|' is removed from the record, because '|' separates the fields in each
                 // saved line.
-                v.CompleteRec = v.CompleteRec.Replace("|", "");
+                item.CompleteRec = item.CompleteRec.Replace("|", "");
                 // The line format is uniqueid|call time|record|date added.
-                strToBeSaved = v.uniqueid.ToString() + "|" + v.DatetimeOfCall.ToString() + "|" + v.CompleteRec.ToString() + "|" + v.DateAdded.ToString() + "\r\n";
+                strToBeSaved = item.uniqueid + "|" + item.DatetimeOfCall.ToString() + "|" + item.CompleteRec + "|" + item.DateAdded.ToString() + "\r\n";
                 // Lines are appended to a .tmp file and swapped in afterwards, so LastData.brarerix
                 // is never left half written. If the list is empty, no .tmp file is made and the
                 // old file is kept.
@@ -239,7 +234,6 @@ namespace CalteRen
             }
             else
             {
-                int myint = 0;
                 string sblQuery = "";
 
                 MySqlConnection myConnection = new MySqlConnection();
@@ -255,7 +249,7 @@ namespace CalteRen
                 if (My.MyProject.Computer.FileSystem.FileExists("w_includetablename.brarerix") == true)
                 {
                     sblQuery += "and table_schema like @schemaName ";
-                    myCommand.Parameters.AddWithValue("@schemaName", "%" + TheConnection.dbName.ToString() + "%");
+                    myCommand.Parameters.AddWithValue("@schemaName", "%" + TheConnection.dbName + "%");
                 }
                 sblQuery += "ORDER BY CREATE_time DESC ";
                 sblQuery += "LIMIT 1 ";
@@ -264,7 +258,7 @@ namespace CalteRen
 
                 // Zero dates are allowed and converted, so zero date values read from the server
                 // do not throw.
-                myConnection.ConnectionString = "Server=" + TheConnection.IPAddress.ToString() + "; Port=" + TheConnection.Port.ToString().ToString() + "; Database=" + TheConnection.dbName.ToString() + "; Uid=" + TheConnection.UserName.ToString() + "; Pwd=" + TheConnection.password.ToString() + "; Convert Zero Datetime=True; Connection Timeout=300; Allow Zero Datetime=True;";
+                myConnection.ConnectionString = MySqlConnectionString();
                 myCommand.CommandText = sblQuery;
                 myCommand.CommandTimeout = 120;
                 myCommand.Connection = myConnection;
@@ -281,9 +275,8 @@ namespace CalteRen
                 catch (Exception ex)
                 {
                     ProjectData.SetProjectError(ex);
-                    Exception evert = ex;
                     // We haven't got any data this run
-                    UpdateScreenText("Problem getting data from MyPBX - Table Check" + "\r\n" + "Full Exception -> " + evert.Message, true);
+                    UpdateScreenText("Problem getting data from MyPBX - Table Check" + "\r\n" + "Full Exception -> " + ex.Message, true);
                     myConnection.Close();
                     ProjectData.ClearProjectError();
                     // On a connection failure the current table name is kept.
@@ -315,7 +308,6 @@ namespace CalteRen
                 catch (Exception ex2)
                 {
                     ProjectData.SetProjectError(ex2);
-                    Exception ex3 = ex2;
                     ProjectData.ClearProjectError();
                 }
             }
@@ -491,7 +483,7 @@ namespace CalteRen
 
                 // The next query time is set whether the routine ran or the settings were refused,
                 // so failures are retried only after queryspeed milliseconds.
-                TheConnection.nextquerydatetime = DateAndTime.Now.AddMilliseconds((double)TheConnection.queryspeed);
+                TheConnection.nextquerydatetime = DateAndTime.Now.AddMilliseconds(TheConnection.queryspeed);
             }
             // The buffer is scrubbed and saved at most once every 8 hours. A default
             // gbl_LastScrubedBuffer passes this test on the first tick.
@@ -501,12 +493,11 @@ namespace CalteRen
                 // Cycle through the records and scrub any that are older 8 hours
                 // We will cycle through the list in reverse as we might be killing 
                 // the pointer otherwise
-                for (int v = Checklist_Working.Count - 1, loopTo = 0; v >= loopTo; v += -1)
+                for (int v = Checklist_Working.Count - 1; v >= 0; v--)
                 {
                     // This loop walks backwards so that removing an entry does not shift the
                     // entries still to be visited.
-                    DuplicateChecking tmpEntry = new DuplicateChecking();
-                    tmpEntry = Checklist_Working[v];
+                    DuplicateChecking tmpEntry = Checklist_Working[v];
                     try
                     {
                         // The cutoff is 8 hours before the call time of the last list entry, not 8
@@ -515,15 +506,12 @@ namespace CalteRen
                         // before 10:00 are dropped.
                         if (DateTime.Compare(tmpEntry.DatetimeOfCall, Checklist_Working[Checklist_Working.Count - 1].DatetimeOfCall.AddHours(-8.0)) < 0)
                         {
-                            string debug = "";
-                            debug = tmpEntry.DatetimeOfCall.ToString() + "," + tmpEntry.CompleteRec;
                             Checklist_Working.Remove(tmpEntry);
                         }
                     }
                     catch (Exception ex)
                     {
                         ProjectData.SetProjectError(ex);
-                        Exception exm = ex;
                         // We don't want to do anything in this exception as it could try to remove items not in the list.
                         ProjectData.ClearProjectError();
                     }
@@ -584,7 +572,6 @@ namespace CalteRen
                         catch (Exception ex1)
                         {
                             ProjectData.SetProjectError(ex1);
-                            Exception mterr1 = ex1;
                             tmrHB.Interval = 5000;
                             tmrHB.Enabled = true;
                             ProjectData.ClearProjectError();
@@ -600,7 +587,6 @@ namespace CalteRen
                         catch (Exception ex2)
                         {
                             ProjectData.SetProjectError(ex2);
-                            Exception mterr2 = ex2;
                             myhbvalue = "";
                             ProjectData.ClearProjectError();
                         }
@@ -616,12 +602,12 @@ namespace CalteRen
                             // The fourth comma-separated field must name this program's own folder
                             // with a trailing backslash. Case and outer whitespace are ignored, so
                             // a heartbeat written for another install is rejected.
-                            if (Operators.CompareString(diagnosis[3].TrimStart(new char[0]).TrimEnd(new char[0]).ToUpper(), (Application.StartupPath + "\\").ToUpper(), false) == 0)
+                            if (Operators.CompareString(diagnosis[3].TrimStart().TrimEnd().ToUpper(), (Application.StartupPath + "\\").ToUpper(), false) == 0)
                             {
                                 // DayOfWeek counts from 0 for Sunday, so adding one gives 1 to 7.
                                 // The third field must encode that same day, so a heartbeat file
                                 // left over from an earlier day fails this test.
-                                if (((int)DateAndTime.Now.DayOfWeek + 1 == Conversions.ToInteger(diagnosis[2].TrimStart(new char[0]).TrimEnd(new char[0])) - 88))
+                                if (((int)DateAndTime.Now.DayOfWeek + 1 == Conversions.ToInteger(diagnosis[2].TrimStart().TrimEnd()) - 88))
                                 {
                                     // Allow it to run
                                     tsDranoliaHB.Text = "HB Received:" + DateAndTime.Now.ToString("HH:mm:ss");
@@ -648,7 +634,6 @@ namespace CalteRen
                             catch (Exception ex3)
                             {
                                 ProjectData.SetProjectError(ex3);
-                                Exception mterr3 = ex3;
                                 tmrHB.Interval = 5000;
                                 tmrHB.Enabled = true;
                                 ProjectData.ClearProjectError();
@@ -678,7 +663,6 @@ namespace CalteRen
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception mterr = ex;
                 tmrHB.Interval = 5000;
                 tmrHB.Enabled = true;
                 ProjectData.ClearProjectError();
