@@ -942,7 +942,7 @@ Public Class frmMain
         End If
         If tmpret <> "" Then
             'Display Name is something that can be added so the user knows what dataset is 
-            Me.Text = "Dranolia FTP Ver 2024 10 A" & "-" & tmpret
+            Me.Text = Gbl_TheMainHeading_Version & "-" & tmpret
         Else
             Me.Text = Gbl_TheMainHeading_Version
         End If
