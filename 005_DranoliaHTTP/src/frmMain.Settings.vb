@@ -168,7 +168,7 @@ Partial Public Class frmMain
         ' On the run that creates DisplayName.txt, DisplayName is still empty. The title stays at
         ' Gbl_TheMainHeading_Version until the next start.
         If DisplayName <> "" Then
-            Me.Text = "Dranolia HTTP Ver 2024 10 A-" & DisplayName
+            Me.Text = Gbl_TheMainHeading_Version & "-" & DisplayName
         Else
             Me.Text = Gbl_TheMainHeading_Version
         End If
