@@ -61,10 +61,10 @@ Partial Public Class frmMain
                 ' becomes 2000. Text that is not a number goes to the Catch.
                 gbl_interval = CInt(strReadFile) * 1000
             Else
-                gbl_interval = gbl_MaxBuffer_Large
+                gbl_interval = 30000
             End If
         Catch ex As Exception
-            gbl_interval = gbl_MaxBuffer_Large
+            gbl_interval = 30000
         End Try
 
         'Read HTTP user into memory
