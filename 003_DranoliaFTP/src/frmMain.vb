@@ -666,10 +666,10 @@ Public Class frmMain
                                 WriteToDebug("Starting Download", "NORMAL")
                                 sftpclient.DownloadFile("/" & item.Name, fs, Nothing)
                                 UpdateStatus("File Has Downloaded " & item.Name)
-                                Dim tmpfglht As FileDetails
-                                tmpfglht.FileName = item.Name
-                                tmpfglht.OnLiveSystem = True
-                                tmp_PrevTimeStampList.Add(tmpfglht)
+                                Dim tmp_FileDetails As FileDetails
+                                tmp_FileDetails.FileName = item.Name
+                                tmp_FileDetails.OnLiveSystem = True
+                                tmp_PrevTimeStampList.Add(tmp_FileDetails)
 
                                 gbl_LastData_DateTime = item.LastWriteTime
 
@@ -711,7 +711,7 @@ Public Class frmMain
     End Sub
 
     Private Function R2_GetPreviousList() As List(Of FileDetails)
-        Dim OuptulijST As New List(Of FileDetails)
+        Dim OutputList As New List(Of FileDetails)
         If My.Computer.FileSystem.FileExists("PBX_LastDirectoryListing.txt") = True Then
             Dim MyFile As New StreamReader("PBX_LastDirectoryListing.txt", System.Text.Encoding.Default)
             Dim slinedata As String = ""
@@ -720,18 +720,18 @@ Public Class frmMain
                 Try
                     slinedata = MyFile.ReadLine
                     slinedata = slinedata.TrimStart.TrimEnd
-                    Dim tmp_flihdtf As New FileDetails
-                    tmp_flihdtf.FileName = slinedata
-                    tmp_flihdtf.OnLiveSystem = False
+                    Dim tmp_FileDetails As New FileDetails
+                    tmp_FileDetails.FileName = slinedata
+                    tmp_FileDetails.OnLiveSystem = False
 
-                    OuptulijST.Add(tmp_flihdtf)
+                    OutputList.Add(tmp_FileDetails)
                 Catch ex As Exception
 
                 End Try
             Loop
             MyFile.Close()
         End If
-        Return OuptulijST
+        Return OutputList
 
     End Function
 
