@@ -14,7 +14,6 @@ Partial Public Class frmMain
 	''' </summary>
 	Public Checklist_Working_R11 As New List(Of DuplicateChecking)
 	Public Checklist_Working_R13 As New List(Of DuplicateChecking)
-	Public Checklist_Working_R14 As List(Of DuplicateChecking) = Checklist_Working_R11
 #End Region
 
 
@@ -345,7 +344,7 @@ Partial Public Class frmMain
 		WriteToDebug("R14_MAIN Saving tmp data", "NORMAL")
 		' Runs even when the token or a fetch failed, saving the buffer with the previous
 		' collection time.
-		Save_TempData(Checklist_Working_R14, gblLastCollectedValue_Routine14.ToString("yyyy-MM-dd HH:mm:ss"))
+		Save_TempData(Checklist_Working_R11, gblLastCollectedValue_Routine14.ToString("yyyy-MM-dd HH:mm:ss"))
 
 		WriteToDebug("Done Saving", "NORMAL")
 		WriteToDebug("---------- End Routine 14 (099) ---------", "NORMAL")
@@ -850,10 +849,10 @@ Partial Public Class frmMain
 	''' As CheckR13_Buffer: at 30000 entries the five oldest go.
 	''' </summary>
 	Private Sub CheckR14_Buffer()
-		If Checklist_Working_R14.Count >= gbl_MaxBuffer_Large Then
+		If Checklist_Working_R11.Count >= gbl_MaxBuffer_Large Then
 			Try
-				Checklist_Working_R14.Sort(Function(x, y) x.DateAdded.CompareTo(y.DateAdded))
-				Checklist_Working_R14.RemoveRange(0, 5)
+				Checklist_Working_R11.Sort(Function(x, y) x.DateAdded.CompareTo(y.DateAdded))
+				Checklist_Working_R11.RemoveRange(0, 5)
 			Catch ex As Exception
 			End Try
 		End If

@@ -118,7 +118,7 @@ Public Class HTTPTests
                        list.Clear()
                        Invoke(f, "ReadFilesIntoGbl")
                        Assert.Equal(1, DirectCast(GetField(f, "Checklist_Working_R10"), IList).Count)
-                       Assert.Equal(1, DirectCast(GetField(f, "Checklist_Working_R14"), IList).Count)
+                       Assert.Equal(1, DirectCast(GetField(f, "Checklist_Working_R11"), IList).Count)
                    End Sub)
     End Sub
 
