@@ -194,7 +194,7 @@ Public Class frmMain
         Try
            
             Dim response As FtpWebResponse = DirectCast(request.GetResponse(), FtpWebResponse)
-            Dim retDirectoryList As String = response.StatusDescription
+            Dim TheStatusDescription As String = response.StatusDescription
             Dim TheStatusCode As FtpStatusCode = response.StatusCode
             response.Close()
             Select Case TheStatusCode
@@ -202,7 +202,7 @@ Public Class frmMain
                     TheReturnValue = "Good"
 
                 Case Else
-                    TheReturnValue = retDirectoryList
+                    TheReturnValue = TheStatusDescription
                     
             End Select
 
@@ -229,7 +229,7 @@ Public Class frmMain
         Try
           
             Dim response As FtpWebResponse = DirectCast(request.GetResponse(), FtpWebResponse)
-            Dim retDirectoryList As String = response.StatusDescription
+            Dim TheStatusDescription As String = response.StatusDescription
             Dim TheStatusCode As FtpStatusCode = response.StatusCode
             response.Close()
             Select Case TheStatusCode
@@ -237,7 +237,7 @@ Public Class frmMain
                     TheReturnValue = "Good"
 
                 Case Else
-                    TheReturnValue = retDirectoryList
+                    TheReturnValue = TheStatusDescription
                   
             End Select
 
