@@ -117,11 +117,11 @@ Partial Public Class frmMain
         ' The window is the 24 hours before now in local time, sent without a zone offset. Run at
         ' 09:30, it asks for 09:30 yesterday to 09:30 today. Now is read twice, so the end can be
         ' slightly later than start plus 24 hours.
-        Dim MuchDate As DateTime = Now
-        MuchDate = MuchDate.AddHours(-24)
-        StartDateTime = MuchDate.ToString("yyyy-MM-ddTHH:mm:ss")
-        MuchDate = Now
-        EndDateTime = MuchDate.ToString("yyyy-MM-ddTHH:mm:ss")
+        Dim WindowDate As DateTime = Now
+        WindowDate = WindowDate.AddHours(-24)
+        StartDateTime = WindowDate.ToString("yyyy-MM-ddTHH:mm:ss")
+        WindowDate = Now
+        EndDateTime = WindowDate.ToString("yyyy-MM-ddTHH:mm:ss")
 
 
         While NothingMoreToCollect = False
