@@ -30,8 +30,6 @@ Partial Public Class frmMain
 
 
         While NothingMoreToCollect = False
-            Dim EncodeString As String = ""
-            EncodeString = Convert.ToBase64String(UTF8Encoding.UTF8.GetBytes(gbl_Username & ":" & gbl_Password))
             Dim tmpConnectStr As String = ""
             tmpConnectStr = "https://api.mypurecloud.ie/api/v2/users?pageSize=500&pageNumber=" & tmpPageCounter.ToString
 
@@ -125,8 +123,6 @@ Partial Public Class frmMain
 
 
         While NothingMoreToCollect = False
-            Dim EncodeString As String = ""
-            EncodeString = Convert.ToBase64String(UTF8Encoding.UTF8.GetBytes(gbl_Username & ":" & gbl_Password))
             Dim tmpConnectStr As String = ""
             tmpConnectStr = "https://api.mypurecloud.ie/api/v2/analytics/conversations/details/query"
 
@@ -245,7 +241,6 @@ Partial Public Class frmMain
     Private Sub ProcessDataForRountine_10(ByVal DataFromPbx As String)
         Dim InRecord As Boolean = False
         Dim tmpBuild As String = ""
-        Dim FoundSpecialChars As Boolean = False
 
         ' Text after the last "conversationEnd" stays in tmpBuild when the loop ends and is not
         ' processed, so GetRoutine10_Data ends each page with one more marker.
@@ -260,7 +255,6 @@ Partial Public Class frmMain
                     ' Chunks of 100 characters or fewer are dropped without logging, though the
                     ' buffer is still reset.
                     If tmpBuild.Length > 100 Then
-                        Dim StartRec As String = ""
                         If Not tmpBuild.Length < 20 Then
                             ' Drops the marker plus the two characters before it, then puts the
                             ' marker in front. The chunk then reads as "conversationEnd", the
@@ -270,9 +264,6 @@ Partial Public Class frmMain
                             tmpBuild = Mid(tmpBuild, 1, tmpBuild.Length - 17)
                         End If
                         tmpBuild = "conversationEnd " & tmpBuild
-                        tmpBuild = tmpBuild
-                        StartRec = ""
-                        StartRec = tmpBuild
 
                         Dim OriginalRec As String = ""
                         Dim SkipUnwanted As Boolean = False
@@ -335,7 +326,6 @@ Partial Public Class frmMain
                         End If
 
                     End If
-                    FoundSpecialChars = True
                     tmpBuild = ""
                 End If
 
@@ -360,7 +350,6 @@ Partial Public Class frmMain
         Dim tmpBuild As String = ""
         Dim OpenBrace As Integer = 0
         Dim StartPoint As Integer = 0
-        Dim EndPoint As Integer = 0
         For br = 0 To tmpData.Length - 1
 
             tmpBuild = tmpBuild & tmpData.Chars(br)
@@ -374,7 +363,6 @@ Partial Public Class frmMain
                 OpenBrace = OpenBrace + 1
             End If
             If tmpData.Chars(br) = "}" Then
-                EndPoint = br
                 OpenBrace = OpenBrace - 1
                 'End of Rec
             End If
@@ -442,7 +430,6 @@ Partial Public Class frmMain
         Dim tmpReadData As String = ""
         Dim OpenBrace As Integer = 0
         Dim StartPoint As Integer = 0
-        Dim EndPoint As Integer = 0
         Dim FIRST_userId As String = "NA"
         Dim LAST_userId As String = "NA"
         Dim First_ext As String = "NA"
@@ -471,7 +458,6 @@ Partial Public Class frmMain
                 End If
 
                 If LineToProcess.Chars(br) = "}" Then
-                    EndPoint = br
                     OpenBrace = OpenBrace - 1
                     'End of Rec
                 End If
@@ -702,9 +688,6 @@ Partial Public Class frmMain
     ''' to the caller.
     ''' </summary>
     Private Sub GetRoutine10_DestoryToken(ByVal TokenID As String)
-        Dim ReturnMessage As String = ""
-        Dim EncodeString As String = ""
-        EncodeString = Convert.ToBase64String(UTF8Encoding.UTF8.GetBytes(gbl_Username & ":" & gbl_Password))
         Dim tmpConnectStr As String = ""
         tmpConnectStr = "https://api.mypurecloud.ie/api/v2/tokens/me"
 
@@ -758,7 +741,6 @@ Partial Public Class frmMain
 
         Catch ex As Exception
             TryCast(ex, WebException)?.Response?.Close()
-            ReturnMessage = "PROB"
         End Try
     End Sub
 

@@ -20,7 +20,6 @@ Partial Public Class frmMain
 #Region "Routine13_CallHist==================================================================================================="
 
     Private Sub ProcessDataForRountine_13(ByVal DataFromPbx As String)
-		Dim tmpFound As Boolean = False
 		Dim tmpInputString As String = ""
 		Dim tmpCounter As Integer
 		Dim tmpNewRecord As String
@@ -38,7 +37,6 @@ Partial Public Class frmMain
 
 						Dim tmp_EndofRecord As Integer
 						If tmpInputString.Length >= 20 Then
-							tmp_EndofRecord = 0
 							' Everything after the last "}" is the next record's "id": key, so it
 							' is cut. "id:" goes back in front because this record's own key was
 							' used up when the buffer was last cleared.
@@ -176,7 +174,6 @@ Partial Public Class frmMain
 
 						Next
 					End If
-					tmpFound = True
 					tmpInputString = ""
 				End If
 			End If
@@ -287,13 +284,9 @@ Partial Public Class frmMain
 		If Not My.Computer.FileSystem.DirectoryExists(Application.StartupPath & "\USERS\") Then My.Computer.FileSystem.CreateDirectory(Application.StartupPath & "\USERS\")
 
 		Try
-			Dim tmpStartDate As String = ""
 			WriteToDebug("R14 (001) Offset Not used", "NORMAL")
 
-			Dim rtnMsg As String = ""
-
 			Try
-				Dim tmpAccessToken As String = ""
 				Dim tmpAccessToken_holder As String = ""
 
 				'------ Get Token
@@ -330,7 +323,6 @@ Partial Public Class frmMain
 					WriteToDebug("Routine 14 - token blank/problem detected " & tmpAccessToken_holder, "NORMAL")
 				End If
 			Catch ex As Exception
-				rtnMsg = "ERROR"
 				WriteToDebug("Routine 14 (E01) - Got Exception MSG: " & ex.Message, "NORMAL")
 				WriteToDebug("Routine 14 (E02) - Got Exception INNER: " & ex.InnerException.Message, "NORMAL")
 				WriteToDebug("Routine 14 (E03) - Got Exception INNER INNER: " & ex.InnerException.InnerException.Message, "NORMAL")
@@ -366,13 +358,10 @@ Partial Public Class frmMain
 		tmpClient.ContentType = "application/x-www-form-urlencoded"
 		WriteToDebug("R14_1 (001d) - Headers Added", "NORMAL")
 
-		Dim tmpClientID As String = ""
-		tmpClientID = gbl_clientID
-
 		Dim tmpPostData As String = ""
 		' Client credentials grant. The .default scope asks for the application permissions
 		' granted to gbl_clientID. The secret is form-encoded, as it may hold "+", "&" or "=".
-		tmpPostData = "client_id=" & tmpClientID & "&scope=https://graph.microsoft.com/.default&client_secret=" & System.Net.WebUtility.UrlEncode(gbl_Password) & "&grant_type=client_credentials"
+		tmpPostData = "client_id=" & gbl_clientID & "&scope=https://graph.microsoft.com/.default&client_secret=" & System.Net.WebUtility.UrlEncode(gbl_Password) & "&grant_type=client_credentials"
 		Dim bytes() As Byte = System.Text.Encoding.ASCII.GetBytes(tmpPostData)
 		Using tmpRequestStream As System.IO.Stream = tmpClient.GetRequestStream()
 			tmpRequestStream.Write(bytes, 0, bytes.Length)
@@ -503,7 +492,6 @@ Partial Public Class frmMain
 		Dim tmpStringCapture As String = ""
 		Dim tmpBracketCounter As Integer = 0
 		Dim tmpStartPos As Integer = 0
-		Dim tmpEndPos As Integer = 0
 
 		Dim tmpCounter As Integer
 		For tmpCounter = 0 To tmpFinD_Value.Length - 1
@@ -516,7 +504,6 @@ Partial Public Class frmMain
 				tmpBracketCounter = tmpBracketCounter + 1
 			End If
 			If tmpFinD_Value.Chars(tmpCounter) = "}" Then
-				tmpEndPos = tmpCounter
 				tmpBracketCounter = tmpBracketCounter - 1
 			End If
 			' Depth back at 0 after a start means one whole user object, nested braces included,
@@ -688,7 +675,6 @@ Partial Public Class frmMain
 	Private Sub GetRoutine14_DataPSTN(ByVal TokenID As String)
 
 		Dim tmpDone As Boolean = False
-		Dim tmpCounter As Integer = 1
 
 		Dim tmpConnectStr As String = ""
 		Dim tmpConnectStr_NextLink As String = ""
@@ -764,7 +750,6 @@ Partial Public Class frmMain
 	Private Sub GetRoutine14_DataDirect(ByVal TokenID As String)
 
 		Dim tmpDone As Boolean = False
-		Dim tmpCounter As Integer = 1
 
 		Dim tmpConnectStr As String = ""
 		Dim tmpConnectStr_NextLink As String = ""
