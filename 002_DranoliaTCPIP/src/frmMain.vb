@@ -307,7 +307,6 @@ Public Class frmMain
         End If
 
         If WorkingString <> "" And gbl_IamConnected = True And gbl_GotCDR = False And Not WorkingString.Contains("You have been disconnected") Then
-            Dim BuildByteArray As Byte() = System.Text.ASCIIEncoding.ASCII.GetBytes(WorkingString)
             ' Each chunk is trimmed, appended and ACKed on its own. The record counts as complete
             ' only when the tick sees a trailing EOT (ChrW(4)).
             gbl_CDR &= WorkingString.Trim

@@ -328,7 +328,6 @@ Public Class frmMain
             'Look at each file
             Dim tmpFileArray() As String = rdr.ReadToEnd.Split(vbCr)
             rdr.Close()
-            Dim tmpName As String = ""
 
             For Each file In tmpFileArray
 
