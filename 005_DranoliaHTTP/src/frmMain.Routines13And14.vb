@@ -33,8 +33,6 @@ Partial Public Class frmMain
 					' A buffer of 100 characters or fewer is dropped, but it is still cleared
 					' below.
 					If tmpInputString.Length > 100 Then
-						Dim tmpFinalRecordBreakDown As String = ""
-
 						Dim tmp_EndofRecord As Integer
 						If tmpInputString.Length >= 20 Then
 							' Everything after the last "}" is the next record's "id": key, so it
