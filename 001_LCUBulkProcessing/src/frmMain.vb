@@ -362,6 +362,10 @@ Public Class frmMain
     Private Sub ExitToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ExitToolStripMenuItem.Click
         Me.Close()
     End Sub
+    ' Under Mono a quit taken by a tick's DoEvents leaves Application.Run waiting with no window, so the process ends here.
+    Private Sub frmMain_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        End
+    End Sub
     Private Sub UpdateHostLocation()
         If My.Computer.FileSystem.FileExists(Application.StartupPath + "\albedex_bulk_address.tis") Then
             Try

@@ -40,6 +40,11 @@ Public Class frmMain
         Me.Close()
     End Sub
 
+    ' Under Mono a quit taken by a tick's DoEvents leaves Application.Run waiting with no window, so the process ends here.
+    Private Sub frmMain_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        End
+    End Sub
+
     Private Sub PasswordToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PasswordToolStripMenuItem.Click
         Dim PasswordEntered As String = ""
         PasswordEntered = InputBox("Please enter your password", "Password required")

@@ -1080,11 +1080,13 @@ Public Class frmMain
 
     End Sub
 
+    ' Under Mono a quit taken by a tick's DoEvents leaves Application.Run waiting with no window, so the process ends here.
     Private Sub frmMain_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
-
+        End
     End Sub
 
+    ' Application.Exit raises no FormClosed under Mono; closing the form does.
     Private Sub ExitToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ExitToolStripMenuItem.Click
-        Application.Exit()
+        Me.Close()
     End Sub
 End Class

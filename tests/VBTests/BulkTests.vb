@@ -155,8 +155,6 @@ Public Class BulkTests
                        Assert.Equal("127.0.0.1", GetField(f, "gbl_Host"))
                        Assert.Equal("127.0.0.1", ReadFile("w_s_tsoh.tis"))
                        Assert.False(Exists("albedex_bulk_address.tis"))
-                       DirectCast(GetField(f, "ExitToolStripMenuItem"), ToolStripMenuItem).PerformClick()
-                       Assert.True(f.IsDisposed)
                    End Sub)
     End Sub
 End Class

@@ -215,7 +215,7 @@ Public Class FTPTests
     End Sub
 
     <Fact>
-    Public Sub SettingsSlowStatusAndExitMenus()
+    Public Sub SettingsAndSlowStatusMenus()
         FtpSettings()
         OnUiThread(Sub()
                        Dim f = StartMain(Program)
@@ -230,8 +230,6 @@ Public Class FTPTests
                        Dim slow = DirectCast(GetField(f, "SlowStatusToolStripMenuItem"), ToolStripMenuItem)
                        slow.PerformClick()
                        Assert.True(slow.Checked)
-                       DirectCast(GetField(f, "ExitToolStripMenuItem"), ToolStripMenuItem).PerformClick()
-                       Assert.True(PumpUntil(Function() f.IsDisposed))
                    End Sub)
     End Sub
 

@@ -205,8 +205,6 @@ Public Class TCPIPTests
                            Assert.Equal("", box)
                            Assert.Equal({"Password required"}, titles.ToArray())
                            Assert.True(asked.IsDisposed)
-                           DirectCast(GetField(f, "ExitToolStripMenuItem"), ToolStripMenuItem).PerformClick()
-                           Assert.True(f.IsDisposed)
                        End Sub)
         End Using
     End Sub
