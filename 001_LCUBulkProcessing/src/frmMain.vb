@@ -308,9 +308,6 @@ Public Class frmMain
 
                 Using reqStream As Stream = getRequest.GetRequestStream()
                     reqStream.Write(dataBytes, 0, dataBytes.Length)
-
-                    reqStream.Close()
-                    reqStream.Dispose()
                 End Using
 
                 WriteOutput("Upload")
