@@ -686,8 +686,6 @@ Partial Public Class frmMain
                 End Try
             Else
                 ' Nothing there, so put in a default value
-                gblLastCollectedValue = Now.AddDays(-1)
-                ' The later assignment wins, so a missing file resumes from twelve hours back.
                 gblLastCollectedValue = Now.AddHours(-12)
                 WriteToDebug("Could not find the file", "NORMAL")
             End If
