@@ -117,6 +117,13 @@ Public Class frmMain
         tmrAuthentication.Interval = 10
         tmrAuthentication.Enabled = True
 
+        ConnectToPbx()
+    End Sub
+
+    ''' <summary>
+    ''' Connects at the start and again from the sending tick while no connection stands.
+    ''' </summary>
+    Private Sub ConnectToPbx()
         Try
             ' If the text does not start with a digit, it is taken as a host name and resolved.
             ' When resolution fails, checkip returns "", Connect throws, and the Catch below runs.
@@ -369,17 +376,7 @@ Public Class frmMain
         ElseIf _socket Is Nothing Then
             ' Not connected and the last try has ended: a new connection every 10 s, a host name
             ' resolved again as at the start.
-            Try
-                If IsNumeric(Mid(gbl_IPAddressFromFile, 1, 1)) = False Then
-                    gbl_IPAddress = checkip(gbl_IPAddressFromFile)
-                End If
-                _socket = New AsyncSocket
-                _socket.Connect(gbl_IPAddress, gbl_Port)
-            Catch ex As Exception
-                WriteToDebug("Failed to make a connection:" & ex.Message)
-                _socket.Close()
-                _socket = Nothing
-            End Try
+            ConnectToPbx()
             tmrCheckSending.Interval = 10000
         End If
     End Sub
